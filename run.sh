@@ -77,7 +77,7 @@ case "${1:-}" in
     build
     start
     rc=0
-    BASE_URL="http://127.0.0.1:$http_port/" dotnet test "$here/tests/UIBasicDataWeb.Tests" -nologo || rc=$?
+    DB_FILE="$db" BASE_URL="http://127.0.0.1:$http_port/" dotnet test "$here/tests/UIBasicDataWeb.Tests" -nologo || rc=$?
     stop
     exit $rc ;;
   *) echo "usage: $0 build | start | stop | test"; exit 2 ;;

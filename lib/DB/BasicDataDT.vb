@@ -1,0 +1,492 @@
+Imports System.Globalization
+
+Namespace DB.BasicData.DAT
+
+    ''' <summary>
+    ''' Reads of the basic code tables. Each function builds one SELECT: parField, when given,
+    ''' replaces the select list (it starts with "Select"); each value argument, when given, adds a
+    ''' condition with a parameter; parWhereTxt (a fragment starting with " and ") is appended as
+    ''' it is; parOrderTxt (the list after Order By), when given, replaces the order by the key
+    ''' (for the tables kept per year: the newest year first, then the code).
+    ''' A date argument keeps the rows active on that date: created on or before it (or with no
+    ''' create date) and not stopped by then. A level argument above 0 keeps that level and the
+    ''' levels below it (and rows with no level).
+    ''' </summary>
+    Public Class BasicDataDT
+
+        ''' <summary>
+        ''' Returns departments (codDepartName A): dptCode and dptName unless parField is given.
+        ''' parLevel above 0 keeps levels from parLevel down; parStopFlag leaves out stopped rows.
+        ''' </summary>
+        Public Shared Function GetDepDT(Optional ByVal parField As String = Nothing, _
+                                        Optional ByVal parID As String = Nothing, _
+                                        Optional ByVal parName As String = Nothing, _
+                                        Optional ByVal parDate As Object = Nothing, _
+                                        Optional ByVal parLevel As Integer = 0, _
+                                        Optional ByVal parStopFlag As Boolean = False, _
+                                        Optional ByVal parWhereTxt As String = Nothing, _
+                                        Optional ByVal parOrderTxt As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parField) <> "" Then
+                strSql = parField
+            Else
+                strSql = " Select A.dptCode, A.dptName "
+            End If
+            strSql &= " From codDepartName A Where 1 = 1 "
+            With objCmd.Parameters
+                If parID <> "" Then
+                    strSql &= " And A.dptCode = @parID "
+                    .Add(New SqlParameter("@parID", parID))
+                End If
+                If parName <> "" Then
+                    strSql &= " And A.dptName Like @parName "
+                    .Add(New SqlParameter("@parName", parName & "%"))
+                End If
+                If parDate & "" <> "" Then
+                    strSql &= " And (A.dptCreateDate Is Null Or A.dptCreateDate <= @parDate) " & _
+                              " And (A.dptStopDate Is Null Or A.dptStopDate > @parDate) "
+                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+                If parLevel > 0 Then
+                    strSql &= " And (A.dptLevel Is Null Or A.dptLevel >= @parLevel) "
+                    .Add(New SqlParameter("@parLevel", parLevel))
+                End If
+                If parStopFlag Then
+                    strSql &= " And Coalesce(A.dptStopFlag, '0') <> '1' "
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.dptCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Returns teams (codTeamName A): teaCode and teaName unless parField is given.
+        ''' </summary>
+        Public Shared Function GetTeamDT(Optional ByVal parField As String = Nothing, _
+                                         Optional ByVal parID As String = Nothing, _
+                                         Optional ByVal parName As String = Nothing, _
+                                         Optional ByVal parDate As Object = Nothing, _
+                                         Optional ByVal parWhereTxt As String = Nothing, _
+                                         Optional ByVal parOrderTxt As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parField) <> "" Then
+                strSql = parField
+            Else
+                strSql = " Select A.teaCode, A.teaName "
+            End If
+            strSql &= " From codTeamName A Where 1 = 1 "
+            With objCmd.Parameters
+                If parID <> "" Then
+                    strSql &= " And A.teaCode = @parID "
+                    .Add(New SqlParameter("@parID", parID))
+                End If
+                If parName <> "" Then
+                    strSql &= " And A.teaName Like @parName "
+                    .Add(New SqlParameter("@parName", parName & "%"))
+                End If
+                If parDate & "" <> "" Then
+                    strSql &= " And (A.teaCreateDate Is Null Or A.teaCreateDate <= @parDate) " & _
+                              " And (A.teaStopDate Is Null Or A.teaStopDate > @parDate) "
+                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.teaCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Returns plan codes (parTableName A, codPlanCode when not given): every column unless
+        ''' parField is given; with parJoinFlag (e.g. ":") only "year:code" and plnPlanName, for a
+        ''' list. A year of 0 or none means every year. parLevel above 0 keeps levels from parLevel
+        ''' down; parStopFlag leaves out stopped rows; parCategory keeps that plan category.
+        ''' </summary>
+        Public Shared Function GetPlanDT(Optional ByVal parField As String = Nothing, _
+                                         Optional ByVal parYear As String = Nothing, _
+                                         Optional ByVal parID As String = Nothing, _
+                                         Optional ByVal parName As String = Nothing, _
+                                         Optional ByVal parLevel As Integer = 0, _
+                                         Optional ByVal parDate As Object = Nothing, _
+                                         Optional ByVal parJoinFlag As String = Nothing, _
+                                         Optional ByVal parStopFlag As Boolean = False, _
+                                         Optional ByVal parWhereTxt As String = Nothing, _
+                                         Optional ByVal parOrderTxt As String = Nothing, _
+                                         Optional ByVal parCategory As String = Nothing, _
+                                         Optional ByVal parTableName As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parTableName) = "" Then
+                parTableName = "codPlanCode"
+            End If
+            If Trim(parField) <> "" Then
+                strSql = parField
+            ElseIf parJoinFlag <> "" Then
+                strSql = " Select Convert(varchar, A.codCodeVer) + '" & Replace(parJoinFlag, "'", "''") & "' + A.plnPlanCode As plnPlanCode, A.plnPlanName "
+            Else
+                strSql = " Select A.* "
+            End If
+            strSql &= " From " & parTableName & " A Where 1 = 1 "
+            With objCmd.Parameters
+                If Val(parYear & "") <> 0 Then
+                    strSql &= " And A.codCodeVer = @parYear "
+                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
+                End If
+                If parID <> "" Then
+                    strSql &= " And A.plnPlanCode = @parID "
+                    .Add(New SqlParameter("@parID", parID))
+                End If
+                If parName <> "" Then
+                    strSql &= " And A.plnPlanName Like @parName "
+                    .Add(New SqlParameter("@parName", parName & "%"))
+                End If
+                If parLevel > 0 Then
+                    strSql &= " And (A.plnLevel Is Null Or A.plnLevel >= @parLevel) "
+                    .Add(New SqlParameter("@parLevel", parLevel))
+                End If
+                If parDate & "" <> "" Then
+                    strSql &= " And (A.plnCreateDate Is Null Or A.plnCreateDate <= @parDate) " & _
+                              " And (A.plnStopDate Is Null Or A.plnStopDate > @parDate) "
+                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+                If parStopFlag Then
+                    strSql &= " And Coalesce(A.plnStopFlag, '0') <> '1' "
+                End If
+                If parCategory <> "" Then
+                    strSql &= " And A.plnCategory = @parCategory "
+                    .Add(New SqlParameter("@parCategory", parCategory))
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.codCodeVer Desc, A.plnPlanCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Returns outlay codes (parTableName A, codOutlayCode when not given): every column unless
+        ''' parField is given. A year of 0 or none means every year. parLevel above 0 keeps levels
+        ''' from parLevel down.
+        ''' </summary>
+        Public Shared Function GetOutlayDT(Optional ByVal parField As String = Nothing, _
+                                           Optional ByVal parYear As String = Nothing, _
+                                           Optional ByVal parID As String = Nothing, _
+                                           Optional ByVal parName As String = Nothing, _
+                                           Optional ByVal parLevel As Integer = 0, _
+                                           Optional ByVal parDate As Object = Nothing, _
+                                           Optional ByVal parWhereTxt As String = Nothing, _
+                                           Optional ByVal parOrderTxt As String = Nothing, _
+                                           Optional ByVal parTableName As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parTableName) = "" Then
+                parTableName = "codOutlayCode"
+            End If
+            If Trim(parField) <> "" Then
+                strSql = parField
+            Else
+                strSql = " Select A.* "
+            End If
+            strSql &= " From " & parTableName & " A Where 1 = 1 "
+            With objCmd.Parameters
+                If Val(parYear & "") <> 0 Then
+                    strSql &= " And A.codCodeVer = @parYear "
+                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
+                End If
+                If parID <> "" Then
+                    strSql &= " And A.oulOutlayCode = @parID "
+                    .Add(New SqlParameter("@parID", parID))
+                End If
+                If parName <> "" Then
+                    strSql &= " And A.oulOutlayName Like @parName "
+                    .Add(New SqlParameter("@parName", parName & "%"))
+                End If
+                If parLevel > 0 Then
+                    strSql &= " And (A.oulLevel Is Null Or A.oulLevel >= @parLevel) "
+                    .Add(New SqlParameter("@parLevel", parLevel))
+                End If
+                If parDate & "" <> "" Then
+                    strSql &= " And (A.oulCreateDate Is Null Or A.oulCreateDate <= @parDate) " & _
+                              " And (A.oulStopDate Is Null Or A.oulStopDate > @parDate) "
+                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.codCodeVer Desc, A.oulOutlayCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Returns business units (codBizName A): every column unless parField is given; with
+        ''' parJoinFlag (e.g. ":") only "year:code" and bizName, for a list. A year of 0 or none
+        ''' means every year.
+        ''' </summary>
+        Public Shared Function GetWorkUnitDT(Optional ByVal parField As String = Nothing, _
+                                             Optional ByVal parYear As String = Nothing, _
+                                             Optional ByVal parID As String = Nothing, _
+                                             Optional ByVal parName As String = Nothing, _
+                                             Optional ByVal parDate As Object = Nothing, _
+                                             Optional ByVal parJoinFlag As String = Nothing, _
+                                             Optional ByVal parWhereTxt As String = Nothing, _
+                                             Optional ByVal parOrderTxt As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parField) <> "" Then
+                strSql = parField
+            ElseIf parJoinFlag <> "" Then
+                strSql = " Select Convert(varchar, A.codCodeVer) + '" & Replace(parJoinFlag, "'", "''") & "' + A.bizCode As bizCode, A.bizName "
+            Else
+                strSql = " Select A.* "
+            End If
+            strSql &= " From codBizName A Where 1 = 1 "
+            With objCmd.Parameters
+                If Val(parYear & "") <> 0 Then
+                    strSql &= " And A.codCodeVer = @parYear "
+                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
+                End If
+                If parID <> "" Then
+                    strSql &= " And A.bizCode = @parID "
+                    .Add(New SqlParameter("@parID", parID))
+                End If
+                If parName <> "" Then
+                    strSql &= " And A.bizName Like @parName "
+                    .Add(New SqlParameter("@parName", parName & "%"))
+                End If
+                If parDate & "" <> "" Then
+                    strSql &= " And (A.bizCreateDate Is Null Or A.bizCreateDate <= @parDate) " & _
+                              " And (A.bizStopDate Is Null Or A.bizStopDate > @parDate) "
+                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.codCodeVer Desc, A.bizCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Returns department-business unit links of codDepBiz (A), every column with dptName and
+        ''' bizName unless parField is given. A year of 0 or none means every year.
+        ''' </summary>
+        Public Shared Function GetDepBizDT(Optional ByVal parField As String = Nothing, _
+                                           Optional ByVal parYear As String = Nothing, _
+                                           Optional ByVal parDepCode As String = Nothing, _
+                                           Optional ByVal parWorkUnitCode As String = Nothing, _
+                                           Optional ByVal parSDate As Object = Nothing, _
+                                           Optional ByVal parWhereTxt As String = Nothing, _
+                                           Optional ByVal parOrderTxt As String = Nothing) As DataTable
+            Return GetLinkDT("codDepBiz", parField, parYear, parDepCode, parWorkUnitCode, parSDate, parWhereTxt, parOrderTxt)
+        End Function
+
+        ''' <summary>
+        ''' Returns department-business unit links of codCtrlDepBiz (A), every column with dptName
+        ''' and bizName unless parField is given. A year of 0 or none means every year.
+        ''' </summary>
+        Public Shared Function GetCtrlDepBizDT(Optional ByVal parField As String = Nothing, _
+                                               Optional ByVal parYear As String = Nothing, _
+                                               Optional ByVal parDepCode As String = Nothing, _
+                                               Optional ByVal parWorkUnitCode As String = Nothing, _
+                                               Optional ByVal parSDate As Object = Nothing, _
+                                               Optional ByVal parWhereTxt As String = Nothing, _
+                                               Optional ByVal parOrderTxt As String = Nothing) As DataTable
+            Return GetLinkDT("codCtrlDepBiz", parField, parYear, parDepCode, parWorkUnitCode, parSDate, parWhereTxt, parOrderTxt)
+        End Function
+
+        ''' <summary>
+        ''' Returns the links of the link table parTableName (A) joined to the department (D) and
+        ''' the business unit of the same year (B), for GetDepBizDT and GetCtrlDepBizDT.
+        ''' </summary>
+        Private Shared Function GetLinkDT(ByVal parTableName As String, _
+                                          ByVal parField As String, _
+                                          ByVal parYear As String, _
+                                          ByVal parDepCode As String, _
+                                          ByVal parWorkUnitCode As String, _
+                                          ByVal parSDate As Object, _
+                                          ByVal parWhereTxt As String, _
+                                          ByVal parOrderTxt As String) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parField) <> "" Then
+                strSql = parField
+            Else
+                strSql = " Select A.*, D.dptName, B.bizName "
+            End If
+            strSql &= " From " & parTableName & " A " & _
+                      " Left Join codDepartName D On D.dptCode = A.dpzDepCode " & _
+                      " Left Join codBizName B On B.codCodeVer = A.codCodeVer And B.bizCode = A.dpzBizCode " & _
+                      " Where 1 = 1 "
+            With objCmd.Parameters
+                If Val(parYear & "") <> 0 Then
+                    strSql &= " And A.codCodeVer = @parYear "
+                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
+                End If
+                If parDepCode <> "" Then
+                    strSql &= " And A.dpzDepCode = @parDepCode "
+                    .Add(New SqlParameter("@parDepCode", parDepCode))
+                End If
+                If parWorkUnitCode <> "" Then
+                    strSql &= " And A.dpzBizCode = @parWorkUnitCode "
+                    .Add(New SqlParameter("@parWorkUnitCode", parWorkUnitCode))
+                End If
+                If parSDate & "" <> "" Then
+                    strSql &= " And (A.dpzCreateDate Is Null Or A.dpzCreateDate <= @parSDate) " & _
+                              " And (A.dpzStopDate Is Null Or A.dpzStopDate > @parSDate) "
+                    .Add(New SqlParameter("@parSDate", CDate(parSDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.codCodeVer Desc, A.dpzDepCode, A.dpzBizCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Returns phrases (basPhrase A) with the department name as depName: every column unless
+        ''' parField is given. With parSysUserNo only the phrases that user may see: the user's own,
+        ''' those shared with everyone (kind 2), with the team parTeamCode (kind 1) and with the
+        ''' department parDepCode (kind 3).
+        ''' </summary>
+        Public Shared Function GetPhraseDT(Optional ByVal parField As String = Nothing, _
+                                           Optional ByVal parID As String = Nothing, _
+                                           Optional ByVal parSysUserNo As String = Nothing, _
+                                           Optional ByVal parName As String = Nothing, _
+                                           Optional ByVal parTeamCode As String = Nothing, _
+                                           Optional ByVal parWhereTxt As String = Nothing, _
+                                           Optional ByVal parOrderTxt As String = Nothing, _
+                                           Optional ByVal parDepCode As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parField) <> "" Then
+                strSql = parField
+            Else
+                strSql = " Select A.*, D.dptName As depName "
+            End If
+            strSql &= " From basPhrase A Left Join codDepartName D On D.dptCode = A.depCode Where 1 = 1 "
+            With objCmd.Parameters
+                If parID <> "" Then
+                    strSql &= " And A.phaCode = @parID "
+                    .Add(New SqlParameter("@parID", parID))
+                End If
+                If parName <> "" Then
+                    strSql &= " And A.phaData Like @parName "
+                    .Add(New SqlParameter("@parName", parName & "%"))
+                End If
+                If parSysUserNo <> "" Then
+                    strSql &= " And (A.usrNo = @parSysUserNo Or A.phaShareKind = '2' "
+                    .Add(New SqlParameter("@parSysUserNo", parSysUserNo))
+                    If parTeamCode <> "" Then
+                        strSql &= " Or (A.phaShareKind = '1' And A.teaCode = @parTeamCode) "
+                        .Add(New SqlParameter("@parTeamCode", parTeamCode))
+                    End If
+                    If parDepCode <> "" Then
+                        strSql &= " Or (A.phaShareKind = '3' And A.depCode = @parDepCode) "
+                        .Add(New SqlParameter("@parDepCode", parDepCode))
+                    End If
+                    strSql &= ") "
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.phaCode, A.usrNo, A.teaCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+    End Class
+
+End Namespace

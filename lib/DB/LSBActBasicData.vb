@@ -1,0 +1,85 @@
+Imports System.Globalization
+
+Namespace DB.LSBAct.DAT
+
+    ''' <summary>
+    ''' Reads of the account codes (actAccCode).
+    ''' </summary>
+    Public Class BasicData
+
+        ''' <summary>
+        ''' Returns account codes: actAccCode A joined to its department D (codDepartName), its
+        ''' plan P (codPlanCode of the same year), its outlay code O (codOutlayCode of the same year)
+        ''' and that code's parent O1 (one level up, whose code begins O's code). Every column of A
+        ''' with dptName and plnPlanName unless parField is given; each value argument, when given,
+        ''' adds a condition (a year of 0 means every year; parDate keeps the codes active on that
+        ''' date); parWhereTxt is appended as it is; parOrderTxt, when given, replaces the order by
+        ''' year (newest first), department and plan.
+        ''' </summary>
+        Public Shared Function GetactAccCodeDT(Optional ByVal parField As String = Nothing, _
+                                               Optional ByVal parDepCode As String = Nothing, _
+                                               Optional ByVal parPlanCode As String = Nothing, _
+                                               Optional ByVal parYear As String = Nothing, _
+                                               Optional ByVal parOutlayCode As String = Nothing, _
+                                               Optional ByVal parDate As Object = Nothing, _
+                                               Optional ByVal parWhereTxt As String = Nothing, _
+                                               Optional ByVal parOrderTxt As String = Nothing) As DataTable
+            Dim objCmd As New SqlCommand
+            Dim strSql As String
+
+            If Trim(parField) <> "" Then
+                strSql = parField
+            Else
+                strSql = " Select A.*, D.dptName, P.plnPlanName "
+            End If
+            strSql &= " From actAccCode A " & _
+                      " Left Join codDepartName D On D.dptCode = A.accDepCode " & _
+                      " Left Join codPlanCode P On P.codCodeVer = A.accCodeVer And P.plnPlanCode = A.accPlanCode " & _
+                      " Left Join codOutlayCode O On O.codCodeVer = A.accCodeVer And O.oulOutlayCode = A.accOutlayCode " & _
+                      " Left Join codOutlayCode O1 On O1.codCodeVer = O.codCodeVer " & _
+                      "      And O.oulOutlayCode Like O1.oulOutlayCode + '_%' And O.oulLevel = O1.oulLevel + 1 " & _
+                      " Where 1 = 1 "
+            With objCmd.Parameters
+                If parDepCode <> "" Then
+                    strSql &= " And A.accDepCode = @parDepCode "
+                    .Add(New SqlParameter("@parDepCode", parDepCode))
+                End If
+                If parPlanCode <> "" Then
+                    strSql &= " And A.accPlanCode = @parPlanCode "
+                    .Add(New SqlParameter("@parPlanCode", parPlanCode))
+                End If
+                If Val(parYear & "") <> 0 Then
+                    strSql &= " And A.accCodeVer = @parYear "
+                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
+                End If
+                If parOutlayCode <> "" Then
+                    strSql &= " And A.accOutlayCode = @parOutlayCode "
+                    .Add(New SqlParameter("@parOutlayCode", parOutlayCode))
+                End If
+                If parDate & "" <> "" Then
+                    strSql &= " And (A.accCreateDate Is Null Or A.accCreateDate <= @parDate) " & _
+                              " And (A.accStopDate Is Null Or A.accStopDate > @parDate) "
+                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+                End If
+            End With
+            strSql &= parWhereTxt
+            If Trim(parOrderTxt) <> "" Then
+                strSql &= " Order By " & parOrderTxt
+            Else
+                strSql &= " Order By A.accCodeVer Desc, A.accDepCode, A.accPlanCode "
+            End If
+
+            objCmd.CommandText = strSql
+            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
+            Try
+                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
+            Finally
+                objCmd.Parameters.Clear()
+                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
+                objCmd.Dispose()
+            End Try
+        End Function
+
+    End Class
+
+End Namespace

@@ -179,7 +179,7 @@ Public Class FrmAccCode
         ' row with the given department, version and plan, so page and selection can be computed
         ' from its position.
         dt = DB.LSBAct.DAT.BasicData.GetactAccCodeDT(" Select Distinct A.accTeaCode, A.accDepCode, A.accPlanCode, A.accCodeVer , D.dptName,  P.plnPlanName ", _
-                                                     IIf(strModFlag = "2", Nothing, strDefDepNo), Nothing, 0, Nothing, Nothing, parWhereTxt, parOrderTxt)
+                                                     IIf(strModFlag = "2", Nothing, strDefDepNo), Nothing, intDefYear, Nothing, Nothing, parWhereTxt, parOrderTxt)
 
         With dt
             If dt.Rows.Count > 0 Then
@@ -331,8 +331,8 @@ Public Class FrmAccCode
     End Sub
 
     ''' <summary>
-    ''' In edit mode the ViewState copy is reused; in add mode the list is rebuilt for the chosen
-    ''' plan version without a department.
+    ''' In edit mode the ViewState copy is reused; in add mode, while the selected list is empty, the
+    ''' list is rebuilt for the chosen plan version without a department.
     ''' </summary>
     Private Sub LoadUnSelectOutlay(Optional ByVal parField As String = Nothing, _
             Optional ByVal parDepCode As String = Nothing, _
@@ -362,7 +362,7 @@ Public Class FrmAccCode
             Me.ViewState("UnSelectDT") = dtUnSel
         Else
             '新增時
-            If Me.ViewState("strWorkStatus") = "add" Then
+            If Me.ViewState("strWorkStatus") = "add" AndAlso Me.ViewState("SelectDT").Rows.Count = 0 Then
                 Dim tmpA() As String
                 Dim strCodeVer, strPlnCode As String
                 If DDLPlan.SelectedValue <> "" Then
@@ -525,8 +525,8 @@ Public Class FrmAccCode
 #Region " DataGrid Function "
 
     ''' <summary>
-    ''' A year of 0 means intDefYear. The department filter is Nothing when strModFlag is "2", so
-    ''' all departments are listed.
+    ''' A year of 0 means intDefYear. When strModFlag is "2" the department filter is parDepCode
+    ''' (Nothing lists all departments); otherwise it is strDefDepNo.
     ''' </summary>
     Private Sub LoadDataSet(Optional ByVal parField As String = Nothing, _
       Optional ByVal parDepCode As String = Nothing, _
@@ -550,7 +550,7 @@ Public Class FrmAccCode
             parOulYear = intDefYear
         End If
 
-        DataGrid1.DataSource = DB.LSBAct.DAT.BasicData.GetactAccCodeDT(field, IIf(strModFlag = "2", Nothing, strDefDepNo), parPlanCode, parOulYear, parOulCode, parDate, parWhereTxt, parOrderTxt)
+        DataGrid1.DataSource = DB.LSBAct.DAT.BasicData.GetactAccCodeDT(field, IIf(strModFlag = "2", parDepCode, strDefDepNo), parPlanCode, parOulYear, parOulCode, parDate, parWhereTxt, parOrderTxt)
         BindFlag = True
 
     End Sub

@@ -364,7 +364,7 @@ Public Class FrmOutlayCode
 
 	Private Sub TxtClear()
 		TBLevel.Text = ""
-		TBCreateDate.Text = BaseBiz.WDateToCDate(CStr(Date.Today) & "/01/01")
+		TBCreateDate.Text = BaseBiz.WDateToCDate(CStr(Date.Today.Year) & "/01/01")
 		TBID.Text = ""
 		TBName.Text = ""
 		TBNo.Text = ""
@@ -884,7 +884,7 @@ Public Class FrmOutlayCode
 				.ExecuteNonQuery()
 			End With
 			WebMsgFun.Show("匯入成功。")
-			Call LoadDataSet()
+			Call LoadDataSet(intWYear, , , 1, , GetFindSql())
 		Catch ex As Exception
 			WebMsgFun.Show(ex.Message)
 		Finally

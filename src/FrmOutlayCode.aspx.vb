@@ -160,6 +160,7 @@ Public Class FrmOutlayCode
 			TBYear.Text = .Item("codCodeVer")
 			TBID.Text = .Item("oulOutlayCode") & ""
 			TBNo.Text = .Item("oulAliasNo") & ""
+			TBAliasName.Text = .Item("oulAliasName") & ""
 			TBName.Text = .Item("oulOutlayName") & ""
 			TBLevel.Text = .Item("oulLevel") & ""
 			TBEndLevel.Text = .Item("oulLevelEnd") & ""

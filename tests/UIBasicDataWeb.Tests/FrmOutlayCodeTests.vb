@@ -103,6 +103,7 @@ Public Class FrmOutlayCodeTests
         objPage.Click("BtnSave")
         Assert.Equal({"V", "115", "AE1", "修改", "1", "113/01/05", "Y", "114/02/03", "99"}, Row(objPage, "AE1"))
         Assert.Equal("N2|簡二|1|1|2025/02/03", Stored("oulAliasNo, oulAliasName, oulAccKind, oulStopFlag, oulStopDate", "AE1"))
+        Assert.Equal("簡二", Shown(New WebForm().Open(PagePath).SelectRow("AE1"), "TBAliasName"))
     End Sub
 
     <Fact>

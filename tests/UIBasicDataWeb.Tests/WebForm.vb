@@ -33,10 +33,11 @@ Public Class WebForm
         Return Post(Nothing, parTarget, parArgument)
     End Function
 
-    ''' <summary>Clicks the grid's select link on the row whose cells include parCellText.</summary>
+    ''' <summary>Clicks the grid's select link on the row whose cells include parCellText (none on the row already selected).</summary>
     Public Function SelectRow(ByVal parCellText As String, Optional ByVal parGrid As String = "DataGrid1") As WebForm
         For Each strRow As String In RowHtml(parGrid)
             If Cells(strRow).Contains(parCellText) Then
+                If Not strRow.Contains("__doPostBack") Then Return Me
                 Return PostBack(Regex.Match(strRow, "__doPostBack\(&#39;([^&]+)&#39;|__doPostBack\('([^']+)'").Groups.Cast(Of Group).Skip(1).First(Function(g) g.Success).Value)
             End If
         Next

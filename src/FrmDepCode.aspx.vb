@@ -264,7 +264,7 @@ Partial Class FrmDepCode
     '說明:Grid中選定資料的編號
 
     If strAddID <> Nothing Then
-     Call MoveToCurrentData(Session("Default_Year"), strAddID)
+     Call MoveToCurrentData(Session("Default_Year"), strAddID, GetFindSql())
      strAddID = Nothing
     Else
      ' Cells(1) holds dptCode. The delete check reads the same cell, so the grid column order must

@@ -175,7 +175,7 @@ Public Class FrmDepBiz
     Private Sub GetCurrentData(Optional ByVal parField As String = Nothing, Optional ByVal parYear As Integer = 0, Optional ByVal parDepCode As String = Nothing, Optional ByVal parWorkUnitCode As String = Nothing, Optional ByVal parSDate As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
 
         Dim objdt As New DataTable
-        objdt = BasicDataDT.GetDepBizDT(Nothing, parYear, parDepCode, parWorkUnitCode, Nothing, parWhereTxt, parOrderTxt)
+        objdt = If(Trim(strTableName) = "codCtrlDepBiz", BasicDataDT.GetCtrlDepBizDT(Nothing, parYear, parDepCode, parWorkUnitCode, Nothing, parWhereTxt, parOrderTxt), BasicDataDT.GetDepBizDT(Nothing, parYear, parDepCode, parWorkUnitCode, Nothing, parWhereTxt, parOrderTxt))
         With objdt
             If .Rows.Count > 0 Then
                 ShowGridSelectData(.Rows(0))
@@ -192,7 +192,7 @@ Public Class FrmDepBiz
     Private Sub MoveToCurrentData(Optional ByVal parField As String = Nothing, Optional ByVal parYear As Integer = 0, Optional ByVal parDepCode As String = Nothing, Optional ByVal parWorkUnitCode As String = Nothing, Optional ByVal parSDate As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
         Dim i As Integer
         Dim objdt As New DataTable
-        objdt = BasicDataDT.GetDepBizDT(Nothing, 0, Nothing, Nothing, Nothing, parWhereTxt, parOrderTxt)
+        objdt = If(Trim(strTableName) = "codCtrlDepBiz", BasicDataDT.GetCtrlDepBizDT(Nothing, 0, Nothing, Nothing, Nothing, parWhereTxt, parOrderTxt), BasicDataDT.GetDepBizDT(Nothing, 0, Nothing, Nothing, Nothing, parWhereTxt, parOrderTxt))
         ' A year of 0 is replaced with the working year before rows are compared.
         If parYear = 0 Then
             parYear = WebDateFun.GetWorkCYear(Nothing, 0)

@@ -76,7 +76,7 @@ Public Class FrmBizName
 
         ' This only sets the data source and raises BindFlag. The actual DataBind happens in
         ' Page_PreRender.
-        objMasterDT = GetWorkUnitDT(parYear, parID, parName, parDate, parJoinFlag, parWhereTxt, parOrderTxt, Nothing)
+        objMasterDT = GetWorkUnitDT(, parYear, parID, parName, parDate, parJoinFlag, parWhereTxt, parOrderTxt)
         DataGrid1.DataSource = objMasterDT
         BindFlag = True
     End Sub
@@ -129,7 +129,7 @@ Public Class FrmBizName
         Dim intI As Integer
         Dim objDT As New DataTable
 
-        objDT = GetWorkUnitDT(, 0, , , , , parWhereTxt, parOrderTxt)
+        objDT = GetWorkUnitDT(, parYear, , , , , parWhereTxt, parOrderTxt)
         With objDT
             If .Rows.Count > 0 Then
                 For intI = 0 To .Rows.Count - 1
@@ -326,7 +326,7 @@ Public Class FrmBizName
     Private Sub DataGrid1_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles DataGrid1.PageIndexChanged
         If ViewState("strWorkStatus") <> "add" AndAlso ViewState("strWorkStatus") <> "edit" AndAlso ViewState("strWorkStatus") <> "search" Then
             DataGrid1.CurrentPageIndex = e.NewPageIndex
-            LoadDataSet(intDefYear, , , 1, , FindWhereText())
+            LoadDataSet(intDefYear, , , 1, , , FindWhereText())
         End If
     End Sub
 
@@ -356,7 +356,7 @@ Public Class FrmBizName
 
     Private Sub BtnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnCancel.Click
         ViewState("strWorkStatus") = "cancel"
-        LoadDataSet(intDefYear, , , 1, , FindWhereText())
+        LoadDataSet(intDefYear, , , 1, , , FindWhereText())
         BtnSaveStatus()
         BtnSearch.Text = "查詢"
     End Sub
@@ -381,7 +381,7 @@ Public Class FrmBizName
             ' "save" leaves add, edit and search mode, so Page_PreRender reloads the fields from
             ' the grid.
             ViewState("strWorkStatus") = "save"
-            LoadDataSet(intDefYear, , , 1, , FindWhereText())
+            LoadDataSet(intDefYear, , , 1, , , FindWhereText())
             BtnSaveStatus()
         Else
             Show(strActResult)
@@ -401,7 +401,7 @@ Public Class FrmBizName
             If DataGrid1.CurrentPageIndex <> 0 And DataGrid1.Items.Count = 1 Then
                 DataGrid1.CurrentPageIndex -= 1
             End If
-            LoadDataSet(intDefYear, , , 1, , FindWhereText())
+            LoadDataSet(intDefYear, , , 1, , , FindWhereText())
         Else
             Show("無資料可刪除")
         End If
@@ -425,7 +425,7 @@ Public Class FrmBizName
             ViewState("strFindID") = TBID.Text
             ViewState("strFindName") = TBName.Text
 
-            LoadDataSet(intDefYear, , , 1, , FindWhereText())
+            LoadDataSet(intDefYear, , , 1, , , FindWhereText())
             sender.text = "查詢"
 
             BtnSaveStatus()
@@ -456,7 +456,7 @@ Public Class FrmBizName
 
     Private Sub BtnImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnImport.Click
         ImportLastYearData(intDefYear)
-        LoadDataSet()
+        LoadDataSet(intDefYear, , , 1, , , FindWhereText())
     End Sub
 
     Private Sub ImportLastYearData(ByVal parYear As Integer)

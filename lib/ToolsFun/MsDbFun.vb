@@ -42,16 +42,7 @@ Namespace ToolsFun
                                    Optional ByVal parTrans As SqlTransaction = Nothing, _
                                    Optional ByVal parParams As SqlParameter() = Nothing, _
                                    Optional ByVal parTimeOut As Integer = -1) As DataTable
-            Dim objCmd As SqlCommand = NewCommand(parSql, parConn, parTrans, parParams, parTimeOut)
-            Try
-                Return GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                If parConn Is Nothing Then
-                    CloseConn(objCmd.Connection)
-                End If
-                objCmd.Dispose()
-            End Try
+            Return RunCommand(parSql, parConn, parTrans, parParams, parTimeOut, Function(objCmd) GetDbTable(objCmd))
         End Function
 
         ''' <summary>
@@ -92,19 +83,7 @@ Namespace ToolsFun
                                  Optional ByVal parTrans As SqlTransaction = Nothing, _
                                  Optional ByVal parParams As SqlParameter() = Nothing, _
                                  Optional ByVal parTimeOut As Integer = -1) As Object
-            Dim objCmd As SqlCommand = NewCommand(parSql, parConn, parTrans, parParams, parTimeOut)
-            Try
-                If objCmd.Connection.State = ConnectionState.Closed Then
-                    objCmd.Connection.Open()
-                End If
-                Return objCmd.ExecuteScalar()
-            Finally
-                objCmd.Parameters.Clear()
-                If parConn Is Nothing Then
-                    CloseConn(objCmd.Connection)
-                End If
-                objCmd.Dispose()
-            End Try
+            Return RunCommand(parSql, parConn, parTrans, parParams, parTimeOut, Function(objCmd) objCmd.ExecuteScalar())
         End Function
 
         ''' <summary>
@@ -115,30 +94,20 @@ Namespace ToolsFun
                                   Optional ByVal parTrans As SqlTransaction = Nothing, _
                                   Optional ByVal parParams As SqlParameter() = Nothing, _
                                   Optional ByVal parTimeOut As Integer = -1) As Integer
-            Dim objCmd As SqlCommand = NewCommand(parSql, parConn, parTrans, parParams, parTimeOut)
-            Try
-                If objCmd.Connection.State = ConnectionState.Closed Then
-                    objCmd.Connection.Open()
-                End If
-                Return objCmd.ExecuteNonQuery()
-            Finally
-                objCmd.Parameters.Clear()
-                If parConn Is Nothing Then
-                    CloseConn(objCmd.Connection)
-                End If
-                objCmd.Dispose()
-            End Try
+            Return RunCommand(parSql, parConn, parTrans, parParams, parTimeOut, Function(objCmd) objCmd.ExecuteNonQuery())
         End Function
 
         ''' <summary>
-        ''' Returns a command for the statement on parConn (or on a new connection), with the
-        ''' transaction, parameters and time-out when given.
+        ''' Returns what parWork gives for a command of the statement on parConn (or on a new
+        ''' connection, opened for it and closed after), with the transaction, parameters and
+        ''' time-out when given.
         ''' </summary>
-        Private Function NewCommand(ByVal parSql As String, _
+        Private Function RunCommand(ByVal parSql As String, _
                                     ByVal parConn As SqlConnection, _
                                     ByVal parTrans As SqlTransaction, _
                                     ByVal parParams As SqlParameter(), _
-                                    ByVal parTimeOut As Integer) As SqlCommand
+                                    ByVal parTimeOut As Integer, _
+                                    ByVal parWork As Func(Of SqlCommand, Object)) As Object
             Dim objCmd As New SqlCommand
             With objCmd
                 .CommandText = parSql
@@ -157,8 +126,19 @@ Namespace ToolsFun
                 If parTimeOut >= 0 Then
                     .CommandTimeout = parTimeOut
                 End If
+                Try
+                    If .Connection.State = ConnectionState.Closed Then
+                        .Connection.Open()
+                    End If
+                    Return parWork(objCmd)
+                Finally
+                    .Parameters.Clear()
+                    If parConn Is Nothing Then
+                        CloseConn(.Connection)
+                    End If
+                    .Dispose()
+                End Try
             End With
-            Return objCmd
         End Function
 
     End Module

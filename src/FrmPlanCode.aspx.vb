@@ -346,7 +346,7 @@ Partial Class FrmPlanCode
     End Sub
     Private Sub TxtClear()
         TBLevel.Text = ""
-        TBCreateDate.Text = BaseBiz.WDateToCDate(Date.Today & "/01/01")
+        TBCreateDate.Text = BaseBiz.WDateToCDate(CStr(Date.Today.Year) & "/01/01")
         TBID.Text = ""
         TBName.Text = ""
         TBNo.Text = ""
@@ -952,7 +952,7 @@ Partial Class FrmPlanCode
                     .CommandText = strSQL
                     .ExecuteNonQuery()
 
-                    LoadDataSet()
+                    LoadDataSet(intDefYear, Nothing, Nothing, 1, Nothing, GetFindSql())
                     WebMsgFun.Show("匯入成功。")
                 End If
             End With

@@ -282,7 +282,7 @@ Public Class FrmPhraseCode
     End Function
     Private Sub TBSearchSql_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBSearchSql.TextChanged
         If TBSearchSql.Text <> "" Then
-            MoveToCurrentData(, TBSearchSql.Text,,,,, GetFindWhereText())
+            MoveToCurrentData(, TBSearchSql.Text,,, strDefTeamNo, GetFindWhereText())
         End If
         TBSearchSql.Text = "輸入片語代碼"
     End Sub
@@ -472,7 +472,7 @@ Public Class FrmPhraseCode
             ViewState("strFindName") = TBName.Text 'A14名稱
             TBFindSql.Value = GetFindWhereText()
 
-            LoadDataSet(, , strSysUserNo,, , GetFindWhereText())
+            LoadDataSet(, , strSysUserNo,, strDefTeamNo, GetFindWhereText())
             sender.text = "查詢"
             BtnSaveStatus()
             ViewState("strWorkStatus") = ""

@@ -26,7 +26,7 @@ Namespace DB.BasicData.DAT
                                         Optional ByVal parStopFlag As Boolean = False, _
                                         Optional ByVal parWhereTxt As String = Nothing, _
                                         Optional ByVal parOrderTxt As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -35,7 +35,7 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.dptCode, A.dptName "
             End If
             strSql &= " From codDepartName A Where 1 = 1 "
-            With objCmd.Parameters
+            With colParams
                 If parID <> "" Then
                     strSql &= " And A.dptCode = @parID "
                     .Add(New SqlParameter("@parID", parID))
@@ -44,11 +44,7 @@ Namespace DB.BasicData.DAT
                     strSql &= " And A.dptName Like @parName "
                     .Add(New SqlParameter("@parName", parName & "%"))
                 End If
-                If parDate & "" <> "" Then
-                    strSql &= " And (A.dptCreateDate Is Null Or A.dptCreateDate <= @parDate) " & _
-                              " And (A.dptStopDate Is Null Or A.dptStopDate > @parDate) "
-                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= ActiveCondition(colParams, "A.dptCreateDate", "A.dptStopDate", parDate)
                 If parLevel > 0 Then
                     strSql &= " And (A.dptLevel Is Null Or A.dptLevel >= @parLevel) "
                     .Add(New SqlParameter("@parLevel", parLevel))
@@ -57,22 +53,7 @@ Namespace DB.BasicData.DAT
                     strSql &= " And Coalesce(A.dptStopFlag, '0') <> '1' "
                 End If
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.dptCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.dptCode")
         End Function
 
         ''' <summary>
@@ -84,7 +65,7 @@ Namespace DB.BasicData.DAT
                                          Optional ByVal parDate As Object = Nothing, _
                                          Optional ByVal parWhereTxt As String = Nothing, _
                                          Optional ByVal parOrderTxt As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -93,7 +74,7 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.teaCode, A.teaName "
             End If
             strSql &= " From codTeamName A Where 1 = 1 "
-            With objCmd.Parameters
+            With colParams
                 If parID <> "" Then
                     strSql &= " And A.teaCode = @parID "
                     .Add(New SqlParameter("@parID", parID))
@@ -102,28 +83,9 @@ Namespace DB.BasicData.DAT
                     strSql &= " And A.teaName Like @parName "
                     .Add(New SqlParameter("@parName", parName & "%"))
                 End If
-                If parDate & "" <> "" Then
-                    strSql &= " And (A.teaCreateDate Is Null Or A.teaCreateDate <= @parDate) " & _
-                              " And (A.teaStopDate Is Null Or A.teaStopDate > @parDate) "
-                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= ActiveCondition(colParams, "A.teaCreateDate", "A.teaStopDate", parDate)
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.teaCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.teaCode")
         End Function
 
         ''' <summary>
@@ -144,7 +106,7 @@ Namespace DB.BasicData.DAT
                                          Optional ByVal parOrderTxt As String = Nothing, _
                                          Optional ByVal parCategory As String = Nothing, _
                                          Optional ByVal parTableName As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parTableName) = "" Then
@@ -158,11 +120,8 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.* "
             End If
             strSql &= " From " & parTableName & " A Where 1 = 1 "
-            With objCmd.Parameters
-                If Val(parYear & "") <> 0 Then
-                    strSql &= " And A.codCodeVer = @parYear "
-                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
-                End If
+            With colParams
+                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
                 If parID <> "" Then
                     strSql &= " And A.plnPlanCode = @parID "
                     .Add(New SqlParameter("@parID", parID))
@@ -175,11 +134,7 @@ Namespace DB.BasicData.DAT
                     strSql &= " And (A.plnLevel Is Null Or A.plnLevel >= @parLevel) "
                     .Add(New SqlParameter("@parLevel", parLevel))
                 End If
-                If parDate & "" <> "" Then
-                    strSql &= " And (A.plnCreateDate Is Null Or A.plnCreateDate <= @parDate) " & _
-                              " And (A.plnStopDate Is Null Or A.plnStopDate > @parDate) "
-                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= ActiveCondition(colParams, "A.plnCreateDate", "A.plnStopDate", parDate)
                 If parStopFlag Then
                     strSql &= " And Coalesce(A.plnStopFlag, '0') <> '1' "
                 End If
@@ -188,22 +143,7 @@ Namespace DB.BasicData.DAT
                     .Add(New SqlParameter("@parCategory", parCategory))
                 End If
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.codCodeVer Desc, A.plnPlanCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.plnPlanCode")
         End Function
 
         ''' <summary>
@@ -220,7 +160,7 @@ Namespace DB.BasicData.DAT
                                            Optional ByVal parWhereTxt As String = Nothing, _
                                            Optional ByVal parOrderTxt As String = Nothing, _
                                            Optional ByVal parTableName As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parTableName) = "" Then
@@ -232,11 +172,8 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.* "
             End If
             strSql &= " From " & parTableName & " A Where 1 = 1 "
-            With objCmd.Parameters
-                If Val(parYear & "") <> 0 Then
-                    strSql &= " And A.codCodeVer = @parYear "
-                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
-                End If
+            With colParams
+                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
                 If parID <> "" Then
                     strSql &= " And A.oulOutlayCode = @parID "
                     .Add(New SqlParameter("@parID", parID))
@@ -249,28 +186,9 @@ Namespace DB.BasicData.DAT
                     strSql &= " And (A.oulLevel Is Null Or A.oulLevel >= @parLevel) "
                     .Add(New SqlParameter("@parLevel", parLevel))
                 End If
-                If parDate & "" <> "" Then
-                    strSql &= " And (A.oulCreateDate Is Null Or A.oulCreateDate <= @parDate) " & _
-                              " And (A.oulStopDate Is Null Or A.oulStopDate > @parDate) "
-                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= ActiveCondition(colParams, "A.oulCreateDate", "A.oulStopDate", parDate)
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.codCodeVer Desc, A.oulOutlayCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.oulOutlayCode")
         End Function
 
         ''' <summary>
@@ -286,7 +204,7 @@ Namespace DB.BasicData.DAT
                                              Optional ByVal parJoinFlag As String = Nothing, _
                                              Optional ByVal parWhereTxt As String = Nothing, _
                                              Optional ByVal parOrderTxt As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -297,11 +215,8 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.* "
             End If
             strSql &= " From codBizName A Where 1 = 1 "
-            With objCmd.Parameters
-                If Val(parYear & "") <> 0 Then
-                    strSql &= " And A.codCodeVer = @parYear "
-                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
-                End If
+            With colParams
+                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
                 If parID <> "" Then
                     strSql &= " And A.bizCode = @parID "
                     .Add(New SqlParameter("@parID", parID))
@@ -310,28 +225,9 @@ Namespace DB.BasicData.DAT
                     strSql &= " And A.bizName Like @parName "
                     .Add(New SqlParameter("@parName", parName & "%"))
                 End If
-                If parDate & "" <> "" Then
-                    strSql &= " And (A.bizCreateDate Is Null Or A.bizCreateDate <= @parDate) " & _
-                              " And (A.bizStopDate Is Null Or A.bizStopDate > @parDate) "
-                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= ActiveCondition(colParams, "A.bizCreateDate", "A.bizStopDate", parDate)
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.codCodeVer Desc, A.bizCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.bizCode")
         End Function
 
         ''' <summary>
@@ -374,7 +270,7 @@ Namespace DB.BasicData.DAT
                                           ByVal parSDate As Object, _
                                           ByVal parWhereTxt As String, _
                                           ByVal parOrderTxt As String) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -386,11 +282,8 @@ Namespace DB.BasicData.DAT
                       " Left Join codDepartName D On D.dptCode = A.dpzDepCode " & _
                       " Left Join codBizName B On B.codCodeVer = A.codCodeVer And B.bizCode = A.dpzBizCode " & _
                       " Where 1 = 1 "
-            With objCmd.Parameters
-                If Val(parYear & "") <> 0 Then
-                    strSql &= " And A.codCodeVer = @parYear "
-                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
-                End If
+            With colParams
+                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
                 If parDepCode <> "" Then
                     strSql &= " And A.dpzDepCode = @parDepCode "
                     .Add(New SqlParameter("@parDepCode", parDepCode))
@@ -399,28 +292,9 @@ Namespace DB.BasicData.DAT
                     strSql &= " And A.dpzBizCode = @parWorkUnitCode "
                     .Add(New SqlParameter("@parWorkUnitCode", parWorkUnitCode))
                 End If
-                If parSDate & "" <> "" Then
-                    strSql &= " And (A.dpzCreateDate Is Null Or A.dpzCreateDate <= @parSDate) " & _
-                              " And (A.dpzStopDate Is Null Or A.dpzStopDate > @parSDate) "
-                    .Add(New SqlParameter("@parSDate", CDate(parSDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= ActiveCondition(colParams, "A.dpzCreateDate", "A.dpzStopDate", parSDate)
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.codCodeVer Desc, A.dpzDepCode, A.dpzBizCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.dpzDepCode, A.dpzBizCode")
         End Function
 
         ''' <summary>
@@ -437,7 +311,7 @@ Namespace DB.BasicData.DAT
                                            Optional ByVal parWhereTxt As String = Nothing, _
                                            Optional ByVal parOrderTxt As String = Nothing, _
                                            Optional ByVal parDepCode As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -446,7 +320,7 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.*, D.dptName As depName "
             End If
             strSql &= " From basPhrase A Left Join codDepartName D On D.dptCode = A.depCode Where 1 = 1 "
-            With objCmd.Parameters
+            With colParams
                 If parID <> "" Then
                     strSql &= " And A.phaCode = @parID "
                     .Add(New SqlParameter("@parID", parID))
@@ -469,22 +343,53 @@ Namespace DB.BasicData.DAT
                     strSql &= ") "
                 End If
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.phaCode, A.usrNo, A.teaCode "
-            End If
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.phaCode, A.usrNo, A.teaCode")
+        End Function
 
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+        ''' <summary>
+        ''' Returns the condition that keeps the rows of year parYear in the column parYearCol, with
+        ''' its parameter added to colParams; "" for a year of 0 or none (every year).
+        ''' </summary>
+        Friend Shared Function YearCondition(ByVal colParams As List(Of SqlParameter), _
+                                             ByVal parYearCol As String, _
+                                             ByVal parYear As String) As String
+            If Val(parYear & "") = 0 Then
+                Return ""
+            End If
+            colParams.Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
+            Return " And " & parYearCol & " = @parYear "
+        End Function
+
+        ''' <summary>
+        ''' Returns the condition that keeps the rows active on parDate: created on or before it (or
+        ''' with no create date) and not stopped by then, with its parameter added to colParams;
+        ''' "" when no date is given.
+        ''' </summary>
+        Friend Shared Function ActiveCondition(ByVal colParams As List(Of SqlParameter), _
+                                               ByVal parCreateCol As String, _
+                                               ByVal parStopCol As String, _
+                                               ByVal parDate As Object) As String
+            If parDate & "" = "" Then
+                Return ""
+            End If
+            colParams.Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
+            Return " And (" & parCreateCol & " Is Null Or " & parCreateCol & " <= @parDate) " & _
+                   " And (" & parStopCol & " Is Null Or " & parStopCol & " > @parDate) "
+        End Function
+
+        ''' <summary>
+        ''' Returns the rows of parSql with parWhereTxt appended, ordered by parOrderTxt when given,
+        ''' else by parKeyOrder, read with the parameters of colParams.
+        ''' </summary>
+        Friend Shared Function RunSelect(ByVal parSql As String, _
+                                         ByVal colParams As List(Of SqlParameter), _
+                                         ByVal parWhereTxt As String, _
+                                         ByVal parOrderTxt As String, _
+                                         ByVal parKeyOrder As String) As DataTable
+            If Trim(parOrderTxt) = "" Then
+                parOrderTxt = parKeyOrder
+            End If
+            Return ToolsFun.MsDbFun.GetDbTable(parSql & parWhereTxt & " Order By " & parOrderTxt, Nothing, Nothing, colParams.ToArray())
         End Function
 
     End Class

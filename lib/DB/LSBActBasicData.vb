@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 Namespace DB.LSBAct.DAT
 
     ''' <summary>
@@ -24,7 +22,7 @@ Namespace DB.LSBAct.DAT
                                                Optional ByVal parDate As Object = Nothing, _
                                                Optional ByVal parWhereTxt As String = Nothing, _
                                                Optional ByVal parOrderTxt As String = Nothing) As DataTable
-            Dim objCmd As New SqlCommand
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -39,7 +37,7 @@ Namespace DB.LSBAct.DAT
                       " Left Join codOutlayCode O1 On O1.codCodeVer = O.codCodeVer " & _
                       "      And O.oulOutlayCode Like O1.oulOutlayCode + '_%' And O.oulLevel = O1.oulLevel + 1 " & _
                       " Where 1 = 1 "
-            With objCmd.Parameters
+            With colParams
                 If parDepCode <> "" Then
                     strSql &= " And A.accDepCode = @parDepCode "
                     .Add(New SqlParameter("@parDepCode", parDepCode))
@@ -48,36 +46,14 @@ Namespace DB.LSBAct.DAT
                     strSql &= " And A.accPlanCode = @parPlanCode "
                     .Add(New SqlParameter("@parPlanCode", parPlanCode))
                 End If
-                If Val(parYear & "") <> 0 Then
-                    strSql &= " And A.accCodeVer = @parYear "
-                    .Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
-                End If
+                strSql &= DB.BasicData.DAT.BasicDataDT.YearCondition(colParams, "A.accCodeVer", parYear)
                 If parOutlayCode <> "" Then
                     strSql &= " And A.accOutlayCode = @parOutlayCode "
                     .Add(New SqlParameter("@parOutlayCode", parOutlayCode))
                 End If
-                If parDate & "" <> "" Then
-                    strSql &= " And (A.accCreateDate Is Null Or A.accCreateDate <= @parDate) " & _
-                              " And (A.accStopDate Is Null Or A.accStopDate > @parDate) "
-                    .Add(New SqlParameter("@parDate", CDate(parDate).ToString("yyyy\/MM\/dd", CultureInfo.InvariantCulture)))
-                End If
+                strSql &= DB.BasicData.DAT.BasicDataDT.ActiveCondition(colParams, "A.accCreateDate", "A.accStopDate", parDate)
             End With
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.accCodeVer Desc, A.accDepCode, A.accPlanCode "
-            End If
-
-            objCmd.CommandText = strSql
-            objCmd.Connection = ToolsFun.MsDbFun.NewConn()
-            Try
-                Return ToolsFun.MsDbFun.GetDbTable(objCmd)
-            Finally
-                objCmd.Parameters.Clear()
-                ToolsFun.MsDbFun.CloseConn(objCmd.Connection)
-                objCmd.Dispose()
-            End Try
+            Return DB.BasicData.DAT.BasicDataDT.RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.accCodeVer Desc, A.accDepCode, A.accPlanCode")
         End Function
 
     End Class

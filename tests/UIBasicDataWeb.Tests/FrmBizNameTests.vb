@@ -15,14 +15,6 @@ Public Class FrmBizNameTests
     End Function
 
     ' The value of a text box, also when it is rendered disabled.
-    Private Shared Function Value(ByVal parPage As WebForm, ByVal parId As String) As String
-        Dim objTag As Match = Regex.Match(parPage.Html, "<input[^>]*id=""" & parId & """[^>]*>")
-        Return Net.WebUtility.HtmlDecode(Regex.Match(objTag.Value, "value=""([^""]*)""").Groups(1).Value)
-    End Function
-
-    Private Shared Function Selected(ByVal parPage As WebForm) As List(Of String)
-        Return parPage.Rows().Single(Function(r) r(0) = "V")
-    End Function
 
     Private Shared Function Codes(ByVal parPage As WebForm) As List(Of String)
         Return parPage.Rows().Select(Function(r) r(2)).ToList()
@@ -37,13 +29,13 @@ Public Class FrmBizNameTests
         Next
         objPage.Open("FrmBizName.aspx")
         Assert.Equal(10, objPage.Rows().Count)
-        Assert.Equal(Code("BR10"), Selected(objPage)(2))
-        Assert.Equal("瀏覽10", Value(objPage, "TBName"))
+        Assert.Equal(Code("BR10"), objPage.MarkedRow()(2))
+        Assert.Equal("瀏覽10", objPage.Shown("TBName"))
         objPage.GoToPage(2)
         Assert.Equal({Code("BR20"), Code("BR21")}, Codes(objPage))
         objPage.SelectRow(Code("BR21"))
-        Assert.Equal(Code("BR21"), Selected(objPage)(2))
-        Assert.Equal("瀏覽21", Value(objPage, "TBName"))
+        Assert.Equal(Code("BR21"), objPage.MarkedRow()(2))
+        Assert.Equal("瀏覽21", objPage.Shown("TBName"))
         Assert.All(objPage.Rows(), Sub(r) Assert.Equal("115", r(1)))
     End Sub
 
@@ -63,10 +55,10 @@ Public Class FrmBizNameTests
         objPage.Fields("TBStopDate") = "115/12/31"
         objPage.Click("BtnSave")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "115", Code("AD"), "新增", "115/03/04", "Y", "115/12/31"}, Selected(objPage))
+        Assert.Equal({"V", "115", Code("AD"), "新增", "115/03/04", "Y", "115/12/31"}, objPage.MarkedRow())
         Assert.All(objPage.Rows(), Sub(r) Assert.Equal("115", r(1)))
-        Assert.Equal("A1", Value(objPage, "TBNo"))
-        Assert.Equal("簡", Value(objPage, "TBAlias"))
+        Assert.Equal("A1", objPage.Shown("TBNo"))
+        Assert.Equal("簡", objPage.Shown("TBAlias"))
         AddRow(objPage, "115", Code("AD"), "重複")
         Assert.Contains("codBizName", Assert.Single(objPage.Alerts))
         Assert.Equal("新增", CStr(TestDb.Exec("select bizName from codBizName where codCodeVer = 115 and bizCode = @p0", Code("AD"))))
@@ -91,9 +83,9 @@ Public Class FrmBizNameTests
         Assert.Contains(Code("IM1"), Codes(objPage))
         Assert.All(objPage.Rows(), Sub(r) Assert.Equal("115", r(1)))
         objPage.SelectRow(Code("IM2"))
-        Assert.Equal({"115", "0"}, {Value(objPage, "TBYear"), objPage.Fields("DDLStop")})
+        Assert.Equal({"115", "0"}, {objPage.Shown("TBYear"), objPage.Fields("DDLStop")})
         AddRow(objPage, "115", Code("IM3"), "匯入後新增")
-        Assert.Equal(Code("IM3"), Selected(objPage)(2))
+        Assert.Equal(Code("IM3"), objPage.MarkedRow()(2))
         Assert.All(objPage.Rows(), Sub(r) Assert.Equal("115", r(1)))
         Assert.Equal({"本年度資料已存在，無法將上年度資料轉入今年度。如要匯入資料，請將本年度資料刪除。"}, objPage.Click("BtnImport").Alerts)
     End Sub
@@ -130,9 +122,9 @@ Public Class FrmBizNameTests
         objPage.Fields("TBStopDate") = "115/06/30"
         objPage.Click("BtnSave")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "115", Code("ED"), "修改後"}, Selected(objPage).Take(4))
-        Assert.Equal({"Y", "115/06/30"}, Selected(objPage).Skip(5))
-        Assert.Equal("E9", Value(objPage, "TBNo"))
+        Assert.Equal({"V", "115", Code("ED"), "修改後"}, objPage.MarkedRow().Take(4))
+        Assert.Equal({"Y", "115/06/30"}, objPage.MarkedRow().Skip(5))
+        Assert.Equal("E9", objPage.Shown("TBNo"))
     End Sub
 
     <Fact>
@@ -159,7 +151,7 @@ Public Class FrmBizNameTests
         objPage.Click("BtnEdit")
         objPage.Fields("TBName") = "不改"
         objPage.Click("BtnCancel")
-        Assert.Equal("取消", Value(objPage, "TBName"))
+        Assert.Equal("取消", objPage.Shown("TBName"))
         objPage.Click("BtnSearch").Click("BtnCancel")
         Assert.True(objPage.IsEnabled("BtnAdd"))
         Assert.False(objPage.IsEnabled("TBName"))
@@ -173,8 +165,8 @@ Public Class FrmBizNameTests
         objPage.Open("FrmBizName.aspx")
         objPage.Fields("TBSearchSql") = Code("JU")
         objPage.PostBack("TBSearchSql")
-        Assert.Equal(Code("JU"), Selected(objPage)(2))
-        Assert.Equal("跳", Value(objPage, "TBName"))
+        Assert.Equal(Code("JU"), objPage.MarkedRow()(2))
+        Assert.Equal("跳", objPage.Shown("TBName"))
         objPage.Fields("TBSearchSql") = Code("JX")
         Assert.Equal({"找不到該筆資料。"}, objPage.PostBack("TBSearchSql").Alerts)
     End Sub

@@ -27,14 +27,6 @@ Public Class FrmDepBizTests
     End Function
 
     ' A text box's value, also while it is disabled.
-    Private Shared Function Shown(ByVal parPage As WebForm, ByVal parId As String) As String
-        Dim objTag As Match = Regex.Match(parPage.Html, "<input[^>]*id=""" & parId & """[^>]*>")
-        Return Regex.Match(objTag.Value, "\svalue=""([^""]*)""").Groups(1).Value
-    End Function
-
-    Private Shared Function Selected(ByVal parPage As WebForm) As List(Of String)
-        Return parPage.Rows().Single(Function(r) r(0) = "V")
-    End Function
 
     ' The single items that the selected row put into the lists, as "dep|year:unit".
     Private Shared Function ShownLink(ByVal parPage As WebForm) As String
@@ -72,9 +64,9 @@ Public Class FrmDepBizTests
         Assert.Equal(10, objPage.Rows().Count)
         Assert.Equal({"V", "部門" & strDep, "業務" & arrUnits(0), "115/01/01", "N", ""}, objPage.Rows()(0))
         objPage.SelectRow("業務" & arrUnits(1))
-        Assert.Equal("業務" & arrUnits(1), Selected(objPage)(2))
+        Assert.Equal("業務" & arrUnits(1), objPage.MarkedRow()(2))
         Assert.Equal(strDep & "|115:" & arrUnits(1), ShownLink(objPage))
-        Assert.Equal("115/02/03", Shown(objPage, "TBCreateDate"))
+        Assert.Equal("115/02/03", objPage.Shown("TBCreateDate"))
 
         objPage.GoToPage(2)
         objPage.SelectRow("業務" & arrUnits(10))
@@ -86,10 +78,10 @@ Public Class FrmDepBizTests
         Dim strDep As String = "DA" & parMenu
         Dim objPage As WebForm = Start(parMenu, strDep, {strDep}, {strDep & "1"})
         objPage.Click("BtnAdd")
-        Assert.Equal("115/01/01", Shown(objPage, "TBCreateDate"))
+        Assert.Equal("115/01/01", objPage.Shown("TBCreateDate"))
         AddLink(objPage, strDep, strDep & "1", parClick:=False)
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "部門" & strDep, "業務" & strDep & "1", "115/01/01", "N", ""}, Selected(objPage))
+        Assert.Equal({"V", "部門" & strDep, "業務" & strDep & "1", "115/01/01", "N", ""}, objPage.MarkedRow())
         Assert.Equal(strDep & "|115:" & strDep & "1", ShownLink(objPage))
         Assert.Equal({"2026/01/01|0|"}, Stored(parMenu, strDep, "1"))
 
@@ -109,7 +101,7 @@ Public Class FrmDepBizTests
         objPage.Fields("DDLStop") = "1" : objPage.Fields("TBStopDate") = "115/06/30"
         objPage.Click("BtnSave")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "部門" & strDep, "業務" & strDep & "3", "115/01/01", "Y", "115/06/30"}, Selected(objPage))
+        Assert.Equal({"V", "部門" & strDep, "業務" & strDep & "3", "115/01/01", "Y", "115/06/30"}, objPage.MarkedRow())
         Assert.Equal({"", "2026/01/01|0|", "2026/01/01|1|2026/06/30"}, Stored(parMenu, strDep, "1", "2", "3"))
     End Sub
 
@@ -166,7 +158,7 @@ Public Class FrmDepBizTests
         AddLink(objPage, strDep & "B", strDep & "1")
         objPage.Fields("TBSearchSql") = strDep & "A"
         objPage.PostBack("TBSearchSql")
-        Assert.Equal("部門" & strDep & "A", Selected(objPage)(1))
+        Assert.Equal("部門" & strDep & "A", objPage.MarkedRow()(1))
         Assert.Equal(strDep & "A|115:" & strDep & "1", ShownLink(objPage))
 
         objPage.Fields("TBSearchSql") = strDep & "Z"

@@ -27,16 +27,6 @@ Public Class FrmDepCodeTests
         Return parPage.Click("BtnSearch")
     End Function
 
-    Private Shared Function MarkedRow(ByVal parPage As WebForm) As List(Of String)
-        Return parPage.Rows().Single(Function(r) r(0) = "V")
-    End Function
-
-    Private Shared Function FieldValue(ByVal parPage As WebForm, ByVal parId As String) As String
-        Dim objTag As Match = Regex.Match(parPage.Html, "<input[^>]*id=""" & parId & """[^>]*>")
-        Dim objValue As Match = Regex.Match(objTag.Value, "\svalue=""([^""]*)""")
-        Return If(objValue.Success, Net.WebUtility.HtmlDecode(objValue.Groups(1).Value), "")
-    End Function
-
     <Fact>
     Public Sub BrowsePagesAndSelectFillsTheForm()
         Dim objPage As WebForm = OpenPage("BRW")
@@ -45,15 +35,15 @@ Public Class FrmDepCodeTests
         Next
         Search(objPage, "", "瀏覽部門")
         Assert.Equal(10, objPage.Rows().Count)
-        Assert.Equal("BRW01", MarkedRow(objPage)(1))
+        Assert.Equal("BRW01", objPage.MarkedRow()(1))
         objPage.GoToPage(2)
         Assert.Equal({"BRW11"}, objPage.Rows().Select(Function(r) r(1)))
-        Assert.Equal("BRW11", FieldValue(objPage, "TBID"))
+        Assert.Equal("BRW11", objPage.Shown("TBID"))
         objPage.GoToPage(1)
         objPage.SelectRow("BRW04")
-        Assert.Equal({"V", "BRW04", "瀏覽部門04", "", "113/01/04", "N", ""}, MarkedRow(objPage))
-        Assert.Equal("瀏覽部門04", FieldValue(objPage, "TBName"))
-        Assert.Equal("113/01/04", FieldValue(objPage, "TBCreateDate"))
+        Assert.Equal({"V", "BRW04", "瀏覽部門04", "", "113/01/04", "N", ""}, objPage.MarkedRow())
+        Assert.Equal("瀏覽部門04", objPage.Shown("TBName"))
+        Assert.Equal("113/01/04", objPage.Shown("TBCreateDate"))
     End Sub
 
     <Fact>
@@ -61,7 +51,7 @@ Public Class FrmDepCodeTests
         TestDb.Exec("INSERT OR IGNORE INTO codTeamName (teaCode, teaName) VALUES ('TADD', '新增隊')")
         TestDb.Exec("INSERT OR IGNORE INTO codTeamName (teaCode, teaName, teaStopDate) VALUES ('TOLD', '停用隊', '2020/01/01')")
         Dim objPage As WebForm = OpenPage("ADD").Click("BtnAdd")
-        Assert.Equal(BaseCDate(Today), FieldValue(objPage, "TBCreateDate"))
+        Assert.Equal(BaseCDate(Today), objPage.Shown("TBCreateDate"))
         Assert.Contains(New KeyValuePair(Of String, String)("TADD", "新增隊"), objPage.Options("DDLTeam"))
         Assert.DoesNotContain(objPage.Options("DDLTeam"), Function(o) o.Key = "TOLD")
         objPage.Fields("TBID") = "ADD01"
@@ -74,8 +64,8 @@ Public Class FrmDepCodeTests
         objPage.Fields("TBStopDate") = "114/02/03"
         objPage.Click("BtnSave")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "ADD01", "新增部門", "A1", "113/01/05", "Y", "114/02/03"}, MarkedRow(objPage))
-        Assert.Equal("114/02/03", FieldValue(objPage, "TBStopDate"))
+        Assert.Equal({"V", "ADD01", "新增部門", "A1", "113/01/05", "Y", "114/02/03"}, objPage.MarkedRow())
+        Assert.Equal("114/02/03", objPage.Shown("TBStopDate"))
         Assert.Matches("selected=""selected"" value=""TADD""", Regex.Match(objPage.Html, "<select[^>]*id=""DDLTeam"".*?</select>", RegexOptions.Singleline).Value)
         Assert.Equal("2024/01/05", CStr(TestDb.Exec("SELECT dptCreateDate FROM codDepartName WHERE dptCode = 'ADD01'")))
         Assert.Equal("1", TestDb.Exec("SELECT dptStopFlag FROM codDepartName WHERE dptCode = 'ADD01'").ToString())
@@ -90,7 +80,7 @@ Public Class FrmDepCodeTests
         objPage.Fields("TBCreateDate") = "112/12/31"
         objPage.Click("BtnSave")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "EDT01", "修改後", "", "112/12/31", "N", ""}, MarkedRow(objPage))
+        Assert.Equal({"V", "EDT01", "修改後", "", "112/12/31", "N", ""}, objPage.MarkedRow())
         Assert.Equal("2023/12/31", CStr(TestDb.Exec("SELECT dptCreateDate FROM codDepartName WHERE dptCode = 'EDT01'")))
         Search(objPage, "EDTXX", "").Click("BtnEdit")
         Assert.Equal({"請點選一筆資料。"}, objPage.Alerts)
@@ -114,7 +104,7 @@ Public Class FrmDepCodeTests
         TestDb.Exec(parUseSql, parCode)
         Jump(objPage, parCode).Click("BtnDelete")
         Assert.Equal({"此部門已經使用中，無法刪除。"}, objPage.Alerts)
-        Assert.Equal(parCode, MarkedRow(objPage)(1))
+        Assert.Equal(parCode, objPage.MarkedRow()(1))
         Assert.Equal(1L, TestDb.Exec("SELECT COUNT(*) FROM codDepartName WHERE dptCode = @p0", parCode))
     End Sub
 
@@ -127,7 +117,7 @@ Public Class FrmDepCodeTests
         objPage.Click("BtnCancel")
         Assert.True(objPage.IsEnabled("BtnAdd"))
         Assert.False(objPage.IsEnabled("BtnSave"))
-        Assert.Equal("CAN01", FieldValue(objPage, "TBID"))
+        Assert.Equal("CAN01", objPage.Shown("TBID"))
         Assert.Equal(0L, TestDb.Exec("SELECT COUNT(*) FROM codDepartName WHERE dptCode = 'CAN02'"))
         objPage.Click("BtnSearch").Click("BtnCancel")
         Assert.Matches("name=""BtnSearch"" value=""查詢""", objPage.Html)
@@ -141,13 +131,13 @@ Public Class FrmDepCodeTests
         AddRow(objPage, "SCH02", "查詢乙部門")
         Search(objPage, "SCH02", "")
         Assert.Equal({"SCH02"}, objPage.Rows().Select(Function(r) r(1)))
-        Assert.Equal("SCH02", FieldValue(objPage, "TBID"))
+        Assert.Equal("SCH02", objPage.Shown("TBID"))
         Search(objPage, "", "查詢甲")
         Assert.Equal({"SCH01"}, objPage.Rows().Select(Function(r) r(1)))
         ' The filter stays for a save: the new row is shown among the filtered rows only.
         AddRow(objPage, "SCH03", "查詢甲二")
         Assert.Equal({"SCH01", "SCH03"}, objPage.Rows().Select(Function(r) r(1)))
-        Assert.Equal("SCH03", MarkedRow(objPage)(1))
+        Assert.Equal("SCH03", objPage.MarkedRow()(1))
         objPage.Click("BtnEdit").Click("BtnSave")
         Assert.Empty(objPage.Alerts)
         Assert.Equal({"SCH01", "SCH03"}, objPage.Rows().Select(Function(r) r(1)))
@@ -159,8 +149,8 @@ Public Class FrmDepCodeTests
         AddRow(objPage, "JMP01", "跳躍甲")
         AddRow(objPage, "JMP02", "跳躍乙")
         Jump(objPage, "JMP01")
-        Assert.Equal("JMP01", MarkedRow(objPage)(1))
-        Assert.Equal("跳躍甲", FieldValue(objPage, "TBName"))
+        Assert.Equal("JMP01", objPage.MarkedRow()(1))
+        Assert.Equal("跳躍甲", objPage.Shown("TBName"))
         Jump(objPage, "JMPXX")
         Assert.Equal({"找不到該筆資料。"}, objPage.Alerts)
     End Sub

@@ -10,10 +10,6 @@ Public Class FrmOutlayCodeTests
     End Function
 
     ' A form field's value, also while it is disabled.
-    Private Shared Function Shown(ByVal parPage As WebForm, ByVal parId As String) As String
-        Dim objTag As Match = Regex.Match(parPage.Html, "<input[^>]*id=""" & parId & """[^>]*>")
-        Return Regex.Match(objTag.Value, "\svalue=""([^""]*)""").Groups(1).Value
-    End Function
 
     ' Searches by name prefix, so that a test sees only its own rows, on one page.
     Private Shared Function Filter(ByVal parPage As WebForm, ByVal parName As String) As WebForm
@@ -51,7 +47,7 @@ Public Class FrmOutlayCodeTests
         Assert.Contains("<td>　　瀏覽三</td>", objPage.Html)
         objPage.SelectRow("BR12")
         Assert.Equal("V", Row(objPage, "BR12")(0))
-        Assert.Equal({"BR12", "瀏覽二", "2"}, {"TBID", "TBName", "TBLevel"}.Select(Function(f) Shown(objPage, f)))
+        Assert.Equal({"BR12", "瀏覽二", "2"}, {"TBID", "TBName", "TBLevel"}.Select(Function(f) objPage.Shown(f)))
     End Sub
 
     <Fact>
@@ -78,7 +74,7 @@ Public Class FrmOutlayCodeTests
         Assert.Equal(10, objPage.Rows().Count)
         objPage.GoToPage(2)
         Assert.Equal({"PG11"}, objPage.Rows().Select(Function(r) r(2)))
-        Assert.Equal("PG11", Shown(objPage, "TBID"))
+        Assert.Equal("PG11", objPage.Shown("TBID"))
     End Sub
 
     <Fact>
@@ -103,7 +99,7 @@ Public Class FrmOutlayCodeTests
         objPage.Click("BtnSave")
         Assert.Equal({"V", "115", "AE1", "修改", "1", "113/01/05", "Y", "114/02/03", "99"}, Row(objPage, "AE1"))
         Assert.Equal("N2|簡二|1|1|2025/02/03", Stored("oulAliasNo, oulAliasName, oulAccKind, oulStopFlag, oulStopDate", "AE1"))
-        Assert.Equal("簡二", Shown(New WebForm().Open(PagePath).SelectRow("AE1"), "TBAliasName"))
+        Assert.Equal("簡二", New WebForm().Open(PagePath).SelectRow("AE1").Shown("TBAliasName"))
     End Sub
 
     <Fact>
@@ -139,7 +135,7 @@ Public Class FrmOutlayCodeTests
         objPage.Click("BtnCancel")
         objPage.Click("BtnEdit").Fields("TBName") = "改過"
         objPage.Click("BtnCancel")
-        Assert.Equal("取消", Shown(objPage, "TBName"))
+        Assert.Equal("取消", objPage.Shown("TBName"))
         objPage.Click("BtnSearch")
         Assert.Contains("LightYellow", objPage.Html)
         objPage.Click("BtnCancel")
@@ -169,7 +165,7 @@ Public Class FrmOutlayCodeTests
         objPage.Fields("TBSearchSql") = "JP1"
         objPage.PostBack("TBSearchSql")
         Assert.Equal("V", Row(objPage, "JP1")(0))
-        Assert.Equal("跳一", Shown(objPage, "TBName"))
+        Assert.Equal("跳一", objPage.Shown("TBName"))
         objPage.Fields("TBSearchSql") = "JPNONE"
         objPage.PostBack("TBSearchSql")
         Assert.Equal({"找不到該筆資料。"}, objPage.Alerts)

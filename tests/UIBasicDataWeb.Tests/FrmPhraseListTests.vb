@@ -43,16 +43,6 @@ Public Class FrmPhraseListTests
         Return parPage.Rows().Select(Function(r) r(1)).ToArray()
     End Function
 
-    Private Shared Function MarkedRow(ByVal parPage As WebForm) As List(Of String)
-        Return parPage.Rows().Single(Function(r) r(0) = "V")
-    End Function
-
-    Private Shared Function FieldValue(ByVal parPage As WebForm, ByVal parId As String) As String
-        Dim objTag As Match = Regex.Match(parPage.Html, "<input[^>]*id=""" & parId & """[^>]*>")
-        Dim objValue As Match = Regex.Match(objTag.Value, "\svalue=""([^""]*)""")
-        Return If(objValue.Success, Net.WebUtility.HtmlDecode(objValue.Groups(1).Value), "")
-    End Function
-
     <Fact>
     Public Sub BrowseListsOwnPhrasesAndOthersByShareKind()
         TestDb.Exec("INSERT OR IGNORE INTO codDepartName (dptCode, dptName) VALUES ('PHB1', '片語部門')")
@@ -70,8 +60,8 @@ Public Class FrmPhraseListTests
         objPage.GoToPage(2)
         Assert.Equal({"BRW48"}, Codes(objPage))
         objPage.GoToPage(1).SelectRow("BRW20")
-        Assert.Equal({"V", "BRW20", "他人BRW20", "2", "0", "0", "片語部門", "T02", "2"}, MarkedRow(objPage))
-        Assert.Equal("他人BRW20", FieldValue(objPage, "TBName"))
+        Assert.Equal({"V", "BRW20", "他人BRW20", "2", "0", "0", "片語部門", "T02", "2"}, objPage.MarkedRow())
+        Assert.Equal("他人BRW20", objPage.Shown("TBName"))
     End Sub
 
     <Theory>
@@ -92,7 +82,7 @@ Public Class FrmPhraseListTests
     Public Sub AddSavesWithTheUsersTeamAndDepartment()
         Dim objPage As WebForm = AddRow(OpenPage(), "ADD01", "新增片語", "1", "2", "3")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal({"V", "ADD01", "新增片語", "1", "2", "3", "T01", "1"}, MarkedRow(objPage).Where(Function(c, i) i <> 6))
+        Assert.Equal({"V", "ADD01", "新增片語", "1", "2", "3", "T01", "1"}, objPage.MarkedRow().Where(Function(c, i) i <> 6))
         Assert.Equal("T01|1|A01|1|2|3", CStr(TestDb.Exec("SELECT teaCode || '|' || usrNo || '|' || depCode || '|' || phaShareKind || '|' || phaEditKind || '|' || phaDelKind FROM basPhrase WHERE phaCode = 'ADD01'")))
     End Sub
 
@@ -105,7 +95,7 @@ Public Class FrmPhraseListTests
         objPage.Fields("TBName") = "修改後"
         objPage.Fields("DDLShare") = "2"
         objPage.Click("BtnSave")
-        Assert.Equal({"V", "EDT01", "修改後", "2", "0", "0", "T01", "1"}, MarkedRow(objPage).Where(Function(c, i) i <> 6))
+        Assert.Equal({"V", "EDT01", "修改後", "2", "0", "0", "T01", "1"}, objPage.MarkedRow().Where(Function(c, i) i <> 6))
         objPage.SelectRow("EDT02").Click("BtnEdit")
         objPage.Fields("TBName") = "他人改"
         objPage.Click("BtnSave")
@@ -133,7 +123,7 @@ Public Class FrmPhraseListTests
         objPage.Click("BtnCancel")
         Assert.True(objPage.IsEnabled("BtnAdd"))
         Assert.False(objPage.IsEnabled("BtnSave"))
-        Assert.Equal("CAN01", FieldValue(objPage, "TBID"))
+        Assert.Equal("CAN01", objPage.Shown("TBID"))
         Assert.Equal(0L, TestDb.Exec("SELECT COUNT(*) FROM basPhrase WHERE phaCode = 'CAN02'"))
         objPage.Click("BtnSearch").Click("BtnCancel")
         Assert.Matches("name=""BtnSearch"" value=""查詢""", objPage.Html)
@@ -148,7 +138,7 @@ Public Class FrmPhraseListTests
         AddRow(objPage, "SCH02", "查詢乙")
         Search(objPage, "SCH02", "")
         Assert.Equal({"SCH02"}, Codes(objPage))
-        Assert.Equal("查詢乙", FieldValue(objPage, "TBName"))
+        Assert.Equal("查詢乙", objPage.Shown("TBName"))
         Search(objPage, "", "查詢甲")
         Assert.Equal({"SCH01"}, Codes(objPage))
         Search(objPage, "", "他人")
@@ -162,11 +152,11 @@ Public Class FrmPhraseListTests
         AddRow(objPage, "JMP02", "跳躍乙")
         Jump(objPage, "JMP01")
         Assert.Empty(objPage.Alerts)
-        Assert.Equal("JMP01", MarkedRow(objPage)(1))
-        Assert.Equal("跳躍甲", FieldValue(objPage, "TBName"))
+        Assert.Equal("JMP01", objPage.MarkedRow()(1))
+        Assert.Equal("跳躍甲", objPage.Shown("TBName"))
         Search(objPage, "", "跳躍")
         Jump(objPage, "JMP02")
-        Assert.Equal("JMP02", MarkedRow(objPage)(1))
+        Assert.Equal("JMP02", objPage.MarkedRow()(1))
         Jump(objPage, "JMPXX")
         Assert.Equal({"找不到該筆資料。"}, objPage.Alerts)
     End Sub

@@ -19,10 +19,6 @@ Public Class FrmPlanCodeTests
         Return TestDb.Exec("Select " & parCol & " From codPlanCode Where codCodeVer=@p0 And plnPlanCode=@p1", parYear, parCode) & ""
     End Function
 
-    Private Shared Function Shown(ByVal parPage As WebForm, ByVal parId As String) As String
-        Return Net.WebUtility.HtmlDecode(Regex.Match(parPage.Html, "<input[^>]*value=""([^""]*)""[^>]*id=""" & parId & """").Groups(1).Value)
-    End Function
-
     <Fact>
     Public Sub AddSavesEveryFieldAndRecomputesLevelEndAndChildCount()
         TestDb.Exec("Delete From codPlanCode Where plnPlanCode Like '1%'")
@@ -45,7 +41,7 @@ Public Class FrmPlanCodeTests
         AddRow(objPage, "1201", "子計畫", "3")
         Assert.Equal({"V", "115", "1201", "子計畫", "3"}, objPage.Rows().First(Function(r) r(0) = "V").Take(5))
         Assert.Contains(">　　子計畫<", objPage.Html)
-        Assert.Equal("子計畫", Shown(objPage, "TBName"))
+        Assert.Equal("子計畫", objPage.Shown("TBName"))
         Assert.Equal({"2", "1", "1", "2", "99"}, {Db("plnLevelEnd", "12"), Db("plnChildCnt", "12"), Db("plnLevelEnd", "1"), Db("plnChildCnt", "1"), Db("plnLevelEnd", "1201")})
     End Sub
 
@@ -65,7 +61,7 @@ Public Class FrmPlanCodeTests
         Assert.Equal("210", objPage.Rows()(0)(2))
         objPage.GoToPage(1).SelectRow("203")
         Assert.Equal("V", objPage.Rows()(3)(0))
-        Assert.Equal("瀏覽03", Shown(objPage, "TBName"))
+        Assert.Equal("瀏覽03", objPage.Shown("TBName"))
     End Sub
 
     <Fact>
@@ -145,7 +141,7 @@ Public Class FrmPlanCodeTests
         AddRow(objPage, "81", "跳轉子", "2")
         Jump(objPage, "8")
         Assert.Equal("8", objPage.Rows().First(Function(r) r(0) = "V")(2))
-        Assert.Equal("跳轉", Shown(objPage, "TBName"))
+        Assert.Equal("跳轉", objPage.Shown("TBName"))
         Jump(objPage, "8999")
         Assert.Equal({"找不到該筆資料。"}, objPage.Alerts)
     End Sub

@@ -69,6 +69,17 @@ Public Class WebForm
             .Select(Function(m) New KeyValuePair(Of String, String)(WebUtility.HtmlDecode(m.Groups(1).Value), WebUtility.HtmlDecode(m.Groups(2).Value))).ToList()
     End Function
 
+    ''' <summary>The value that the input with this id shows, enabled or not.</summary>
+    Public Function Shown(ByVal parId As String) As String
+        Dim objTag As Match = Regex.Match(Html, "<input[^>]*id=""" & Regex.Escape(parId) & """[^>]*>")
+        Return If(Attr(objTag.Value, "value"), "")
+    End Function
+
+    ''' <summary>The cells of the grid's row marked V, the selected one.</summary>
+    Public Function MarkedRow(Optional ByVal parGrid As String = "DataGrid1") As List(Of String)
+        Return Rows(parGrid).Single(Function(r) r(0) = "V")
+    End Function
+
     ''' <summary>Whether the control with this id is rendered enabled.</summary>
     Public Function IsEnabled(ByVal parId As String) As Boolean
         Dim objTag As Match = Regex.Match(Html, "<(input|select|textarea)[^>]*id=""" & Regex.Escape(parId) & """[^>]*>")

@@ -301,7 +301,7 @@ Namespace DB.BasicData.DAT
         ''' Returns phrases (basPhrase A) with the department name as depName: every column unless
         ''' parField is given. With parSysUserNo only the phrases that user may see: the user's own,
         ''' those shared with everyone (kind 2), with the team parTeamCode (kind 1) and with the
-        ''' department parDepCode (kind 3).
+        ''' department parDepCode (kind 3); by code, that user's own phrase first.
         ''' </summary>
         Public Shared Function GetPhraseDT(Optional ByVal parField As String = Nothing, _
                                            Optional ByVal parID As String = Nothing, _
@@ -343,7 +343,7 @@ Namespace DB.BasicData.DAT
                     strSql &= ") "
                 End If
             End With
-            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.phaCode, A.usrNo, A.teaCode")
+            Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, If(parSysUserNo <> "", "A.phaCode, Case When A.usrNo = @parSysUserNo Then 0 Else 1 End, A.usrNo, A.teaCode", "A.phaCode, A.usrNo, A.teaCode"))
         End Function
 
         ''' <summary>

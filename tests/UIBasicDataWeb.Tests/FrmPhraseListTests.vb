@@ -72,9 +72,10 @@ Public Class FrmPhraseListTests
     Public Sub OthersPhraseOffersEditAndDeleteByItsKinds(ByVal parTeam As String, ByVal parDep As String, ByVal parEdit As String, ByVal parDel As String, _
                                                          ByVal parCanEdit As Boolean, ByVal parCanDelete As Boolean)
         AddOther("PRM01", parTeam, parDep, "2", parEdit, parDel)
-        Dim objPage As WebForm = AddRow(OpenPage(), "PRM00", "自己的")
+        Dim objPage As WebForm = AddRow(OpenPage(), "PRM01", "自己的", "2")
         Assert.True(objPage.IsEnabled("BtnEdit") And objPage.IsEnabled("BtnDelete"))
-        objPage.SelectRow("PRM01")
+        objPage.SelectRow("他人PRM01")
+        Assert.Equal("他人PRM01", objPage.Shown("TBName"))
         Assert.Equal({parCanEdit, parCanDelete}, {objPage.IsEnabled("BtnEdit"), objPage.IsEnabled("BtnDelete")})
     End Sub
 

@@ -6,8 +6,6 @@
 '   a + b, text with text             -> a || b               (additions, with a number, stay)
 '   SELECT [DISTINCT] TOP n ...       -> SELECT ... LIMIT n   (at the end of the same query level)
 '   UPDATE T SET ... FROM T A WHERE   -> UPDATE T AS A SET ... WHERE
-'   N'text'                           -> 'text'
-'   dbo.T                             -> T
 '   @Param                            -> @param                (parameter names match in any case)
 Imports System.Text
 
@@ -144,8 +142,7 @@ Public Class SqlRewriter
                 Dim e As Integer = sql.IndexOf("*/", i + 2, StringComparison.Ordinal)
                 i = If(e < 0, n, e + 2)
                 toks.Add(New SqlToken(TokKind.Comment, sql.Substring(start, i - start)))
-            ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso sql(i + 1) = "'"c) Then
-                If c <> "'"c Then i += 1 : start = i
+            ElseIf c = "'"c Then
                 i += 1
                 While i < n
                     If sql(i) = "'"c Then
@@ -284,21 +281,9 @@ Public Class SqlRewriter
     Private Sub RewriteStatement(statement As List(Of SqlNode))
         If statement.Count = 0 Then Return
         _aliases = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-        RemoveDbo(statement)
         CollectAliases(statement)
         RewriteLevel(statement)
         RewriteUpdateFrom(statement)
-    End Sub
-
-    Private Shared Sub RemoveDbo(nodes As List(Of SqlNode))
-        For i As Integer = nodes.Count - 1 To 0 Step -1
-            If nodes(i).IsGroup Then
-                RemoveDbo(nodes(i).Kids)
-            ElseIf nodes(i).IsWord("dbo") AndAlso i + 2 < nodes.Count AndAlso nodes(i + 1).IsKind(TokKind.Dot) _
-                   AndAlso (i = 0 OrElse Not nodes(i - 1).IsKind(TokKind.Dot)) Then
-                nodes.RemoveRange(i, 2)
-            End If
-        Next
     End Sub
 
     ''' <summary>Finds "FROM T A", "JOIN T AS A", "UPDATE T", "INTO T" at every level.</summary>

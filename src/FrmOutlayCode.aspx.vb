@@ -255,7 +255,7 @@ Public Class FrmOutlayCode
 					' strAddID is set only by a successful add in this same request. Because it is
 					' a plain field, it is gone on the next postback.
 					If strAddID <> Nothing Then
-						MoveToCurrentData(Session("Default_Year"), strAddID)
+						MoveToCurrentData(Session("Default_Year"), strAddID, GetFindSql())
 						strAddID = Nothing
 					Else
 						' Cell 2 holds the code, and GetFindSql keeps the current filter applied.

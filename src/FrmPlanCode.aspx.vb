@@ -226,7 +226,7 @@ Partial Class FrmPlanCode
                 End If
                 '[2]取得Detail資料
                 If strAddID <> Nothing Then     '新增時才會進來
-                    MoveToCurrentData(Session("Default_Year"), strAddID)
+                    MoveToCurrentData(Session("Default_Year"), strAddID, GetFindSql())
                     strAddID = Nothing
                 Else
                     ' Cells(2) holds the plan code and Cells(1) the year. The delete and edit

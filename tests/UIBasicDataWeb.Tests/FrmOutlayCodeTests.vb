@@ -103,6 +103,20 @@ Public Class FrmOutlayCodeTests
     End Sub
 
     <Fact>
+    Public Sub AddUnderSearchKeepsTheFilterThroughCancel()
+        TestDb.Exec("delete from codOutlayCode where oulOutlayCode like 'AF%'")
+        For intI As Integer = 0 To 10
+            TestDb.Exec("insert into codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName, oulLevel) values (115, @p0, @p1, 1)", "AF" & intI.ToString("00"), If(intI = 10, "篩選一", "其他"))
+        Next
+        Dim objPage As WebForm = Filter(New WebForm().Open(PagePath), "篩選")
+        AddRow(objPage, "AF11", "篩選二", "1")
+        Assert.Equal({"AF10", "AF11"}, objPage.Rows().Select(Function(r) r(2)))
+        Assert.Equal("V", Row(objPage, "AF11")(0))
+        objPage.Click("BtnAdd").Click("BtnCancel")
+        Assert.Equal({"AF10", "AF11"}, objPage.Rows().Select(Function(r) r(2)))
+    End Sub
+
+    <Fact>
     Public Sub DeleteRemovesTheSelectedRow()
         Dim objPage As WebForm = New WebForm().Open(PagePath)
         AddRow(objPage, "DL1", "刪除", "1")

@@ -46,6 +46,23 @@ Public Class FrmPlanCodeTests
     End Sub
 
     <Fact>
+    Public Sub AddUnderSearchKeepsTheFilterThroughCancel()
+        TestDb.Exec("Delete From codPlanCode Where plnPlanCode Like '7%'")
+        For i As Integer = 0 To 10
+            TestDb.Exec("Insert Into codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) Values (115, @p0, @p1, 1)", "7" & i.ToString("00"), If(i = 10, "篩選一", "其他"))
+        Next
+        Dim objPage As WebForm = New WebForm().Open(Url)
+        objPage.Click("BtnSearch")
+        objPage.Fields("TBName") = "篩選"
+        objPage.Click("BtnSearch")
+        AddRow(objPage, "711", "篩選二", "1")
+        Assert.Equal({"710", "711"}, objPage.Rows().Select(Function(r) r(2)))
+        Assert.Equal("711", objPage.MarkedRow()(2))
+        objPage.Click("BtnAdd").Click("BtnCancel")
+        Assert.Equal({"710", "711"}, objPage.Rows().Select(Function(r) r(2)))
+    End Sub
+
+    <Fact>
     Public Sub BrowsePagesAndSelectsWithinSearch()
         TestDb.Exec("Delete From codPlanCode Where plnPlanCode Like '2%'")
         Dim objPage As WebForm = New WebForm().Open(Url)

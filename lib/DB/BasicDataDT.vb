@@ -45,10 +45,7 @@ Namespace DB.BasicData.DAT
                     .Add(New SqlParameter("@parName", parName & "%"))
                 End If
                 strSql &= ActiveCondition(colParams, "A.dptCreateDate", "A.dptStopDate", parDate)
-                If parLevel > 0 Then
-                    strSql &= " And (A.dptLevel Is Null Or A.dptLevel >= @parLevel) "
-                    .Add(New SqlParameter("@parLevel", parLevel))
-                End If
+                strSql &= LevelCondition(colParams, "A.dptLevel", parLevel)
                 If parStopFlag Then
                     strSql &= " And Coalesce(A.dptStopFlag, '0') <> '1' "
                 End If
@@ -130,10 +127,7 @@ Namespace DB.BasicData.DAT
                     strSql &= " And A.plnPlanName Like @parName "
                     .Add(New SqlParameter("@parName", parName & "%"))
                 End If
-                If parLevel > 0 Then
-                    strSql &= " And (A.plnLevel Is Null Or A.plnLevel >= @parLevel) "
-                    .Add(New SqlParameter("@parLevel", parLevel))
-                End If
+                strSql &= LevelCondition(colParams, "A.plnLevel", parLevel)
                 strSql &= ActiveCondition(colParams, "A.plnCreateDate", "A.plnStopDate", parDate)
                 If parStopFlag Then
                     strSql &= " And Coalesce(A.plnStopFlag, '0') <> '1' "
@@ -182,10 +176,7 @@ Namespace DB.BasicData.DAT
                     strSql &= " And A.oulOutlayName Like @parName "
                     .Add(New SqlParameter("@parName", parName & "%"))
                 End If
-                If parLevel > 0 Then
-                    strSql &= " And (A.oulLevel Is Null Or A.oulLevel >= @parLevel) "
-                    .Add(New SqlParameter("@parLevel", parLevel))
-                End If
+                strSql &= LevelCondition(colParams, "A.oulLevel", parLevel)
                 strSql &= ActiveCondition(colParams, "A.oulCreateDate", "A.oulStopDate", parDate)
             End With
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.oulOutlayCode")
@@ -361,6 +352,21 @@ Namespace DB.BasicData.DAT
         End Function
 
         ''' <summary>
+        ''' Returns the condition that keeps level parLevel and the levels below it (and rows with
+        ''' no level) in the column parLevelCol, with its parameter added to colParams; "" for a
+        ''' level of 0 or less.
+        ''' </summary>
+        Friend Shared Function LevelCondition(ByVal colParams As List(Of SqlParameter), _
+                                              ByVal parLevelCol As String, _
+                                              ByVal parLevel As Integer) As String
+            If parLevel <= 0 Then
+                Return ""
+            End If
+            colParams.Add(New SqlParameter("@parLevel", parLevel))
+            Return " And (" & parLevelCol & " Is Null Or " & parLevelCol & " >= @parLevel) "
+        End Function
+
+        ''' <summary>
         ''' Returns the condition that keeps the rows active on parDate: created on or before it (or
         ''' with no create date) and not stopped by then, with its parameter added to colParams;
         ''' "" when no date is given.
@@ -379,17 +385,20 @@ Namespace DB.BasicData.DAT
 
         ''' <summary>
         ''' Returns the rows of parSql with parWhereTxt appended, ordered by parOrderTxt when given,
-        ''' else by parKeyOrder, read with the parameters of colParams.
+        ''' else by parKeyOrder, read with the parameters of colParams, on parConn and parTrans when
+        ''' given.
         ''' </summary>
         Friend Shared Function RunSelect(ByVal parSql As String, _
                                          ByVal colParams As List(Of SqlParameter), _
                                          ByVal parWhereTxt As String, _
                                          ByVal parOrderTxt As String, _
-                                         ByVal parKeyOrder As String) As DataTable
+                                         ByVal parKeyOrder As String, _
+                                         Optional ByVal parConn As SqlConnection = Nothing, _
+                                         Optional ByVal parTrans As SqlTransaction = Nothing) As DataTable
             If Trim(parOrderTxt) = "" Then
                 parOrderTxt = parKeyOrder
             End If
-            Return ToolsFun.MsDbFun.GetDbTable(parSql & parWhereTxt & " Order By " & parOrderTxt, Nothing, Nothing, colParams.ToArray())
+            Return ToolsFun.MsDbFun.GetDbTable(parSql & parWhereTxt & " Order By " & parOrderTxt, parConn, parTrans, colParams.ToArray())
         End Function
 
     End Class

@@ -20,7 +20,7 @@ Namespace DB.BaseSql.DAT
                                              Optional ByVal parOrderTxt As String = Nothing, _
                                              Optional ByVal parConn As SqlConnection = Nothing, _
                                              Optional ByVal parTrans As SqlTransaction = Nothing) As DataTable
-            Dim colParams As New ArrayList
+            Dim colParams As New List(Of SqlParameter)
             Dim strSql As String
 
             If Trim(parField) <> "" Then
@@ -37,18 +37,8 @@ Namespace DB.BaseSql.DAT
                 strSql &= " And A.plnCateName Like @parCateName "
                 colParams.Add(New SqlParameter("@parCateName", parCateName & "%"))
             End If
-            If parLevel > 0 Then
-                strSql &= " And (A.plnLevel Is Null Or A.plnLevel >= @parLevel) "
-                colParams.Add(New SqlParameter("@parLevel", parLevel))
-            End If
-            strSql &= parWhereTxt
-            If Trim(parOrderTxt) <> "" Then
-                strSql &= " Order By " & parOrderTxt
-            Else
-                strSql &= " Order By A.plnCateCode "
-            End If
-
-            Return ToolsFun.MsDbFun.GetDbTable(strSql, parConn, parTrans, colParams.ToArray(GetType(SqlParameter)))
+            strSql &= DB.BasicData.DAT.BasicDataDT.LevelCondition(colParams, "A.plnLevel", parLevel)
+            Return DB.BasicData.DAT.BasicDataDT.RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.plnCateCode", parConn, parTrans)
         End Function
 
     End Class

@@ -175,11 +175,11 @@ Public Class FrmAccCode
 
         Dim i As Integer
         Dim dt As New DataTable
-        ' Reloads the list with the same department rule as LoadDataSet and searches it for the
-        ' row with the given department, version and plan, so page and selection can be computed
-        ' from its position.
+        ' Reloads the list with the same department rule and search criteria as LoadDataSet and
+        ' searches it for the row with the given department, version and plan, so page and
+        ' selection can be computed from its position.
         dt = DB.LSBAct.DAT.BasicData.GetactAccCodeDT(" Select Distinct A.accTeaCode, A.accDepCode, A.accPlanCode, A.accCodeVer , D.dptName,  P.plnPlanName ", _
-                                                     IIf(strModFlag = "2", Nothing, strDefDepNo), Nothing, intDefYear, Nothing, Nothing, parWhereTxt, parOrderTxt)
+                                                     IIf(strModFlag = "2", Me.ViewState("strFindDep"), strDefDepNo), Me.ViewState("strFindPlan"), intDefYear, Nothing, Nothing, parWhereTxt, parOrderTxt)
 
         With dt
             If dt.Rows.Count > 0 Then
@@ -580,7 +580,7 @@ Public Class FrmAccCode
         If Me.ViewState("strWorkStatus") <> "add" AndAlso Me.ViewState("strWorkStatus") <> "edit" AndAlso Me.ViewState("strWorkStatus") <> "search" Then
             DataGrid1.CurrentPageIndex = e.NewPageIndex ', DataGrid1.CurrentPageIndex = 換頁時,看目前在第幾頁(原本也只取得這個值) '不可刪此行，藍色跑出
             '依登入者類別秀資料
-            Call LoadDataSet(, , , intDefYear, , , Me.ViewState("strFindSql"))
+            Call LoadDataSet(, Me.ViewState("strFindDep"), Me.ViewState("strFindPlan"), intDefYear, , , Me.ViewState("strFindSql"))
         End If
     End Sub
 
@@ -647,6 +647,8 @@ Public Class FrmAccCode
 
     Private Sub BtnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnCancel.Click
         Me.ViewState("strWorkStatus") = "cancel"
+        Me.ViewState("strFindDep") = Nothing
+        Me.ViewState("strFindPlan") = Nothing
         '將原始資料載入
         '依登入者類別秀資料
         Call LoadDataSet(" Select Distinct A.accTeaCode, A.accPlanCode, A.accCodeVer , D.dptName,  P.plnPlanName ", _
@@ -701,7 +703,7 @@ Public Class FrmAccCode
             '將原始資料載入
             '依登入者類別秀資料
             Call LoadDataSet(" Select Distinct A.accTeaCode, A.accPlanCode, A.accCodeVer , D.dptName,  P.plnPlanName ", _
-                         IIf(strModFlag = "2", Nothing, strDefDepNo), , , , Me.ViewState("strFindSql"))
+                         IIf(strModFlag = "2", Me.ViewState("strFindDep"), strDefDepNo), Me.ViewState("strFindPlan"), , , Me.ViewState("strFindSql"))
             Call BtnSaveStatus()
 
         Else
@@ -729,7 +731,7 @@ Public Class FrmAccCode
                 DataGrid1.CurrentPageIndex -= 1
             End If
             Call LoadDataSet(" Select Distinct A.accTeaCode, A.accPlanCode, A.accCodeVer , D.dptName,  P.plnPlanName ", _
-                             IIf(strModFlag = "2", Nothing, strDefDepNo), , , , Me.ViewState("strFindSql"))
+                             IIf(strModFlag = "2", Me.ViewState("strFindDep"), strDefDepNo), Me.ViewState("strFindPlan"), , , Me.ViewState("strFindSql"))
         Else
             WebMsgFun.Show("無資料可刪除")
         End If
@@ -764,6 +766,9 @@ Public Class FrmAccCode
                 End If
             End If
 
+            ' The criteria are kept so paging, save and delete list the same rows.
+            Me.ViewState("strFindDep") = DDLDep.SelectedValue
+            Me.ViewState("strFindPlan") = plnCode
             '依據使用者所選條件傳入WHERE條件，以便組SQL語法作為資料之過濾
             '依填寫條件進行搭配過濾
             '  目前為年度區段DropDownList內容。

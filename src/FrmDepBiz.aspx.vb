@@ -378,6 +378,7 @@ Public Class FrmDepBiz
     Private Sub TxtClear()
 
         TBCreateDate.Text = intDefYear & "/01/01"
+        TBStopDate.Text = ""
 
         DDLStop.SelectedIndex = -1
         DDLDep.SelectedIndex = -1

@@ -62,8 +62,8 @@ Partial Class FrmDepCode
   strDefRankNo = Session("Default_RankNo")
 
   If IsPostBack = False Then
-   ' Only teams valid as of today are offered, so a record whose teaCode is no longer in the list
-   ' gets no matching team when shown.
+   ' Only teams valid as of today are offered; ShowGridSelectData adds a record's teaCode that is
+   ' no longer in the list, so a save keeps it.
    Call ToolsFun.WebDDListFun.SetItems(DDLTeam, DB.BasicData.DAT.BasicDataDT.GetTeamDT("", Nothing, Nothing, Today.Date, Nothing, Nothing), Nothing, Nothing, False, False)
    ' On first load the filter comes from the hidden TBFindSql field, which BtnSearch_Click fills
    ' with the current search fragment.
@@ -129,6 +129,7 @@ Partial Class FrmDepCode
    DDLBizFlag.SelectedIndex = FindIdx(DDLBizFlag.Items, .Item("dptWorkFlag") & "", False) '業務部門別	dptWorkFlag
    DDLCtrlFlag.SelectedIndex = FindIdx(DDLCtrlFlag.Items, .Item("depCtrlAllFlag") & "", False) '列管部門別	depCtrlAllFlag
    DDLTeamFlag.SelectedIndex = FindIdx(DDLTeamFlag.Items, .Item("dptTeamFlag") & "", False) '隊別旗號	dptTeamFlag
+   If FindIdx(DDLTeam.Items, .Item("teaCode") & "", False) < 0 Then DDLTeam.Items.Add(.Item("teaCode") & "")
    DDLTeam.SelectedIndex = FindIdx(DDLTeam.Items, .Item("teaCode") & "", False) '隊別代碼	teaCode
    DDLStop.SelectedIndex = FindIdx(DDLStop.Items, Trim(.Item("dptStopFlag") & ""), False) '停用註記	dptStopFlag
    TBStopDate.Text = BaseBiz.WDateToCDate(.Item("dptStopDate") & "") '停用日期	dptStopDate
@@ -666,12 +667,12 @@ Partial Class FrmDepCode
  Private Sub BtnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnDelete.Click
   If DataGrid1.Items.Count > 0 Then
    '資料刪除試中
-   Call UpdateDeleteData()
+   Dim blnDeleted As Boolean = UpdateDeleteData()
    ' "Delete" is none of add, edit or search, so Page_PreRender reselects a row and refills the
    ' form after the reload.
    Me.ViewState("strWorkStatus") = "Delete"
    '刪完後，跳到第一筆
-   If DataGrid1.CurrentPageIndex <> 0 And DataGrid1.Items.Count = 1 Then
+   If blnDeleted And DataGrid1.CurrentPageIndex <> 0 And DataGrid1.Items.Count = 1 Then
     DataGrid1.CurrentPageIndex -= 1
    End If
    Call LoadDataSet(CStr(intDefYear), , , , , GetFindSql())
@@ -846,13 +847,13 @@ Partial Class FrmDepCode
  '** Function: UpdateDeleteData
  '** Abstract: 資料刪除
  '** Input: 
- '** Returns: 
+ '** Returns: True when the row was deleted
  '** Description:
  '** Modiication history :
  '**     No.      Date     Programmer  Description
  '**     1.       
  '*******************************************************************************************
- Private Sub UpdateDeleteData()
+ Private Function UpdateDeleteData() As Boolean
   Dim dbCmd As New SqlCommand   '建立資料庫指令變數(sqlClient)
 
 
@@ -871,6 +872,7 @@ Partial Class FrmDepCode
     Try
      .Connection.Open()
      .ExecuteNonQuery()
+     UpdateDeleteData = True
     Catch se As Exception
      ' Database errors are shown to the user, not rethrown. BtnDelete_Click still reloads the grid
      ' afterwards.
@@ -884,7 +886,7 @@ Partial Class FrmDepCode
    Call ToolsFun.WebMsgFun.Show("此部門已經使用中，無法刪除。")
   End If
 
- End Sub 'UpdateDeleteData
+ End Function 'UpdateDeleteData
 
 
  '*******************************************************************************************

@@ -185,10 +185,19 @@ Public Class FrmAccCodeTests
         objPage.Click("BtnSearch")
         Assert.Equal({"VXTD/115/XSP"}, Pairs(objPage))
 
+        ' Paging and delete keep the plan filter; XZD/XSQ would come last without it.
+        For intI As Integer = 0 To 10
+            TestDb.Exec("Insert Into actAccCode (accCodeVer, accDepCode, accPlanCode, accOutlayCode) Values (115, @p0, 'XSP', '')", "XU" & intI.ToString("00"))
+        Next
+        TestDb.Exec("Insert Into actAccCode (accCodeVer, accDepCode, accPlanCode, accOutlayCode) Values (115, 'XZD', 'XSQ', '')")
         objPage.Click("BtnSearch")
         objPage.Fields("DDLPlan") = "115:XSP"
         objPage.Click("BtnSearch")
-        Assert.Equal({"VXSD/115/XSP", "XTD/115/XSP"}, Pairs(objPage))
+        Assert.Equal({"VXSD/115/XSP", "XTD/115/XSP", "XU00/115/XSP"}, Pairs(objPage).Take(3))
+        objPage.GoToPage(2)
+        Assert.Equal({"VXU08/115/XSP", "XU09/115/XSP", "XU10/115/XSP"}, Pairs(objPage))
+        objPage.Click("BtnDelete")
+        Assert.Equal({"VXU09/115/XSP", "XU10/115/XSP"}, Pairs(objPage))
     End Sub
 
     <Fact>

@@ -103,6 +103,10 @@ Public Class FrmDepBizTests
         Assert.Empty(objPage.Alerts)
         Assert.Equal({"V", "部門" & strDep, "業務" & strDep & "3", "115/01/01", "Y", "115/06/30"}, objPage.MarkedRow())
         Assert.Equal({"", "2026/01/01|0|", "2026/01/01|1|2026/06/30"}, Stored(parMenu, strDep, "1", "2", "3"))
+
+        ' An add from the stopped row starts with an empty stop date.
+        AddLink(objPage, strDep, strDep & "1")
+        Assert.Equal({"2026/01/01|0|"}, Stored(parMenu, strDep, "1"))
     End Sub
 
     <Theory, InlineData(3), InlineData(4)>

@@ -74,14 +74,16 @@ Public Class FrmDepCodeTests
     <Fact>
     Public Sub EditKeepsTheCodeLocked()
         Dim objPage As WebForm = AddRow(OpenPage("EDT"), "EDT01", "修改前", "113/03/01")
-        objPage.Click("BtnEdit")
+        ' A team that is no longer offered stays the record's own.
+        TestDb.Exec("UPDATE codDepartName SET teaCode = 'TGONE' WHERE dptCode = 'EDT01'")
+        Jump(objPage, "EDT01").Click("BtnEdit")
         Assert.False(objPage.IsEnabled("TBID"))
         objPage.Fields("TBName") = "修改後"
         objPage.Fields("TBCreateDate") = "112/12/31"
         objPage.Click("BtnSave")
         Assert.Empty(objPage.Alerts)
         Assert.Equal({"V", "EDT01", "修改後", "", "112/12/31", "N", ""}, objPage.MarkedRow())
-        Assert.Equal("2023/12/31", CStr(TestDb.Exec("SELECT dptCreateDate FROM codDepartName WHERE dptCode = 'EDT01'")))
+        Assert.Equal("2023/12/31|TGONE", CStr(TestDb.Exec("SELECT dptCreateDate || '|' || teaCode FROM codDepartName WHERE dptCode = 'EDT01'")))
         Search(objPage, "EDTXX", "").Click("BtnEdit")
         Assert.Equal({"請點選一筆資料。"}, objPage.Alerts)
     End Sub

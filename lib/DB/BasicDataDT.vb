@@ -35,21 +35,13 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.dptCode, A.dptName "
             End If
             strSql &= " From codDepartName A Where 1 = 1 "
-            With colParams
-                If parID <> "" Then
-                    strSql &= " And A.dptCode = @parID "
-                    .Add(New SqlParameter("@parID", parID))
-                End If
-                If parName <> "" Then
-                    strSql &= " And A.dptName Like @parName "
-                    .Add(New SqlParameter("@parName", parName & "%"))
-                End If
-                strSql &= ActiveCondition(colParams, "A.dptCreateDate", "A.dptStopDate", parDate)
-                strSql &= LevelCondition(colParams, "A.dptLevel", parLevel)
-                If parStopFlag Then
-                    strSql &= " And Coalesce(A.dptStopFlag, '0') <> '1' "
-                End If
-            End With
+            strSql &= EqualCondition(colParams, "A.dptCode", "@parID", parID)
+            strSql &= PrefixCondition(colParams, "A.dptName", "@parName", parName)
+            strSql &= ActiveCondition(colParams, "A.dptCreateDate", "A.dptStopDate", parDate)
+            strSql &= LevelCondition(colParams, "A.dptLevel", parLevel)
+            If parStopFlag Then
+                strSql &= " And Coalesce(A.dptStopFlag, '0') <> '1' "
+            End If
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.dptCode")
         End Function
 
@@ -71,17 +63,9 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.teaCode, A.teaName "
             End If
             strSql &= " From codTeamName A Where 1 = 1 "
-            With colParams
-                If parID <> "" Then
-                    strSql &= " And A.teaCode = @parID "
-                    .Add(New SqlParameter("@parID", parID))
-                End If
-                If parName <> "" Then
-                    strSql &= " And A.teaName Like @parName "
-                    .Add(New SqlParameter("@parName", parName & "%"))
-                End If
-                strSql &= ActiveCondition(colParams, "A.teaCreateDate", "A.teaStopDate", parDate)
-            End With
+            strSql &= EqualCondition(colParams, "A.teaCode", "@parID", parID)
+            strSql &= PrefixCondition(colParams, "A.teaName", "@parName", parName)
+            strSql &= ActiveCondition(colParams, "A.teaCreateDate", "A.teaStopDate", parDate)
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.teaCode")
         End Function
 
@@ -117,26 +101,15 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.* "
             End If
             strSql &= " From " & parTableName & " A Where 1 = 1 "
-            With colParams
-                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
-                If parID <> "" Then
-                    strSql &= " And A.plnPlanCode = @parID "
-                    .Add(New SqlParameter("@parID", parID))
-                End If
-                If parName <> "" Then
-                    strSql &= " And A.plnPlanName Like @parName "
-                    .Add(New SqlParameter("@parName", parName & "%"))
-                End If
-                strSql &= LevelCondition(colParams, "A.plnLevel", parLevel)
-                strSql &= ActiveCondition(colParams, "A.plnCreateDate", "A.plnStopDate", parDate)
-                If parStopFlag Then
-                    strSql &= " And Coalesce(A.plnStopFlag, '0') <> '1' "
-                End If
-                If parCategory <> "" Then
-                    strSql &= " And A.plnCategory = @parCategory "
-                    .Add(New SqlParameter("@parCategory", parCategory))
-                End If
-            End With
+            strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
+            strSql &= EqualCondition(colParams, "A.plnPlanCode", "@parID", parID)
+            strSql &= PrefixCondition(colParams, "A.plnPlanName", "@parName", parName)
+            strSql &= LevelCondition(colParams, "A.plnLevel", parLevel)
+            strSql &= ActiveCondition(colParams, "A.plnCreateDate", "A.plnStopDate", parDate)
+            If parStopFlag Then
+                strSql &= " And Coalesce(A.plnStopFlag, '0') <> '1' "
+            End If
+            strSql &= EqualCondition(colParams, "A.plnCategory", "@parCategory", parCategory)
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.plnPlanCode")
         End Function
 
@@ -166,19 +139,11 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.* "
             End If
             strSql &= " From " & parTableName & " A Where 1 = 1 "
-            With colParams
-                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
-                If parID <> "" Then
-                    strSql &= " And A.oulOutlayCode = @parID "
-                    .Add(New SqlParameter("@parID", parID))
-                End If
-                If parName <> "" Then
-                    strSql &= " And A.oulOutlayName Like @parName "
-                    .Add(New SqlParameter("@parName", parName & "%"))
-                End If
-                strSql &= LevelCondition(colParams, "A.oulLevel", parLevel)
-                strSql &= ActiveCondition(colParams, "A.oulCreateDate", "A.oulStopDate", parDate)
-            End With
+            strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
+            strSql &= EqualCondition(colParams, "A.oulOutlayCode", "@parID", parID)
+            strSql &= PrefixCondition(colParams, "A.oulOutlayName", "@parName", parName)
+            strSql &= LevelCondition(colParams, "A.oulLevel", parLevel)
+            strSql &= ActiveCondition(colParams, "A.oulCreateDate", "A.oulStopDate", parDate)
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.oulOutlayCode")
         End Function
 
@@ -206,18 +171,10 @@ Namespace DB.BasicData.DAT
                 strSql = " Select A.* "
             End If
             strSql &= " From codBizName A Where 1 = 1 "
-            With colParams
-                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
-                If parID <> "" Then
-                    strSql &= " And A.bizCode = @parID "
-                    .Add(New SqlParameter("@parID", parID))
-                End If
-                If parName <> "" Then
-                    strSql &= " And A.bizName Like @parName "
-                    .Add(New SqlParameter("@parName", parName & "%"))
-                End If
-                strSql &= ActiveCondition(colParams, "A.bizCreateDate", "A.bizStopDate", parDate)
-            End With
+            strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
+            strSql &= EqualCondition(colParams, "A.bizCode", "@parID", parID)
+            strSql &= PrefixCondition(colParams, "A.bizName", "@parName", parName)
+            strSql &= ActiveCondition(colParams, "A.bizCreateDate", "A.bizStopDate", parDate)
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.bizCode")
         End Function
 
@@ -273,18 +230,10 @@ Namespace DB.BasicData.DAT
                       " Left Join codDepartName D On D.dptCode = A.dpzDepCode " & _
                       " Left Join codBizName B On B.codCodeVer = A.codCodeVer And B.bizCode = A.dpzBizCode " & _
                       " Where 1 = 1 "
-            With colParams
-                strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
-                If parDepCode <> "" Then
-                    strSql &= " And A.dpzDepCode = @parDepCode "
-                    .Add(New SqlParameter("@parDepCode", parDepCode))
-                End If
-                If parWorkUnitCode <> "" Then
-                    strSql &= " And A.dpzBizCode = @parWorkUnitCode "
-                    .Add(New SqlParameter("@parWorkUnitCode", parWorkUnitCode))
-                End If
-                strSql &= ActiveCondition(colParams, "A.dpzCreateDate", "A.dpzStopDate", parSDate)
-            End With
+            strSql &= YearCondition(colParams, "A.codCodeVer", parYear)
+            strSql &= EqualCondition(colParams, "A.dpzDepCode", "@parDepCode", parDepCode)
+            strSql &= EqualCondition(colParams, "A.dpzBizCode", "@parWorkUnitCode", parWorkUnitCode)
+            strSql &= ActiveCondition(colParams, "A.dpzCreateDate", "A.dpzStopDate", parSDate)
             Return RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.codCodeVer Desc, A.dpzDepCode, A.dpzBizCode")
         End Function
 
@@ -312,14 +261,8 @@ Namespace DB.BasicData.DAT
             End If
             strSql &= " From basPhrase A Left Join codDepartName D On D.dptCode = A.depCode Where 1 = 1 "
             With colParams
-                If parID <> "" Then
-                    strSql &= " And A.phaCode = @parID "
-                    .Add(New SqlParameter("@parID", parID))
-                End If
-                If parName <> "" Then
-                    strSql &= " And A.phaData Like @parName "
-                    .Add(New SqlParameter("@parName", parName & "%"))
-                End If
+                strSql &= EqualCondition(colParams, "A.phaCode", "@parID", parID)
+                strSql &= PrefixCondition(colParams, "A.phaData", "@parName", parName)
                 If parSysUserNo <> "" Then
                     strSql &= " And (A.usrNo = @parSysUserNo Or A.phaShareKind = '2' "
                     .Add(New SqlParameter("@parSysUserNo", parSysUserNo))
@@ -349,6 +292,36 @@ Namespace DB.BasicData.DAT
             End If
             colParams.Add(New SqlParameter("@parYear", CInt(Val(parYear & ""))))
             Return " And " & parYearCol & " = @parYear "
+        End Function
+
+        ''' <summary>
+        ''' Returns the condition that keeps the rows whose column parCol is parValue, with its
+        ''' parameter parParam added to colParams; "" when no value is given.
+        ''' </summary>
+        Friend Shared Function EqualCondition(ByVal colParams As List(Of SqlParameter), _
+                                              ByVal parCol As String, _
+                                              ByVal parParam As String, _
+                                              ByVal parValue As String) As String
+            If parValue = "" Then
+                Return ""
+            End If
+            colParams.Add(New SqlParameter(parParam, parValue))
+            Return " And " & parCol & " = " & parParam & " "
+        End Function
+
+        ''' <summary>
+        ''' Returns the condition that keeps the rows whose column parCol begins with parValue,
+        ''' with its parameter parParam added to colParams; "" when no value is given.
+        ''' </summary>
+        Friend Shared Function PrefixCondition(ByVal colParams As List(Of SqlParameter), _
+                                               ByVal parCol As String, _
+                                               ByVal parParam As String, _
+                                               ByVal parValue As String) As String
+            If parValue = "" Then
+                Return ""
+            End If
+            colParams.Add(New SqlParameter(parParam, parValue & "%"))
+            Return " And " & parCol & " Like " & parParam & " "
         End Function
 
         ''' <summary>

@@ -37,22 +37,11 @@ Namespace DB.LSBAct.DAT
                       " Left Join codOutlayCode O1 On O1.codCodeVer = O.codCodeVer " & _
                       "      And O.oulOutlayCode Like O1.oulOutlayCode + '_%' And O.oulLevel = O1.oulLevel + 1 " & _
                       " Where 1 = 1 "
-            With colParams
-                If parDepCode <> "" Then
-                    strSql &= " And A.accDepCode = @parDepCode "
-                    .Add(New SqlParameter("@parDepCode", parDepCode))
-                End If
-                If parPlanCode <> "" Then
-                    strSql &= " And A.accPlanCode = @parPlanCode "
-                    .Add(New SqlParameter("@parPlanCode", parPlanCode))
-                End If
-                strSql &= DB.BasicData.DAT.BasicDataDT.YearCondition(colParams, "A.accCodeVer", parYear)
-                If parOutlayCode <> "" Then
-                    strSql &= " And A.accOutlayCode = @parOutlayCode "
-                    .Add(New SqlParameter("@parOutlayCode", parOutlayCode))
-                End If
-                strSql &= DB.BasicData.DAT.BasicDataDT.ActiveCondition(colParams, "A.accCreateDate", "A.accStopDate", parDate)
-            End With
+            strSql &= DB.BasicData.DAT.BasicDataDT.EqualCondition(colParams, "A.accDepCode", "@parDepCode", parDepCode)
+            strSql &= DB.BasicData.DAT.BasicDataDT.EqualCondition(colParams, "A.accPlanCode", "@parPlanCode", parPlanCode)
+            strSql &= DB.BasicData.DAT.BasicDataDT.YearCondition(colParams, "A.accCodeVer", parYear)
+            strSql &= DB.BasicData.DAT.BasicDataDT.EqualCondition(colParams, "A.accOutlayCode", "@parOutlayCode", parOutlayCode)
+            strSql &= DB.BasicData.DAT.BasicDataDT.ActiveCondition(colParams, "A.accCreateDate", "A.accStopDate", parDate)
             Return DB.BasicData.DAT.BasicDataDT.RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.accCodeVer Desc, A.accDepCode, A.accPlanCode")
         End Function
 

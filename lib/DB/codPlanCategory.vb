@@ -29,14 +29,8 @@ Namespace DB.BaseSql.DAT
                 strSql = " Select A.plnCateCode, A.plnCateName "
             End If
             strSql &= " From codPlanCategory A Where 1 = 1 "
-            If parCateCode <> "" Then
-                strSql &= " And A.plnCateCode = @parCateCode "
-                colParams.Add(New SqlParameter("@parCateCode", parCateCode))
-            End If
-            If parCateName <> "" Then
-                strSql &= " And A.plnCateName Like @parCateName "
-                colParams.Add(New SqlParameter("@parCateName", parCateName & "%"))
-            End If
+            strSql &= DB.BasicData.DAT.BasicDataDT.EqualCondition(colParams, "A.plnCateCode", "@parCateCode", parCateCode)
+            strSql &= DB.BasicData.DAT.BasicDataDT.PrefixCondition(colParams, "A.plnCateName", "@parCateName", parCateName)
             strSql &= DB.BasicData.DAT.BasicDataDT.LevelCondition(colParams, "A.plnLevel", parLevel)
             Return DB.BasicData.DAT.BasicDataDT.RunSelect(strSql, colParams, parWhereTxt, parOrderTxt, "A.plnCateCode", parConn, parTrans)
         End Function

@@ -950,11 +950,11 @@ Public Class FrmAccCode
                         ' the outlay code; the "all" row "113:" gives an empty code.
                         .Parameters("@paraccOutlayCode").Value = DGSelect.Items(i).Cells(2).Text.Split(":")(1)
                         ' With intDefYear = 113 this is the string "2024/01/01".
-                        .Parameters("@paraccCreateDate").Value = Val(intDefYear + 1911) & "/01/01"
+                        .Parameters("@paraccCreateDate").Value = (intDefYear + 1911) & "/01/01"
                         ' The same CBSelect box that marks rows for BtnRemove sets the stop flag
                         ' here; checked gives "1" and today's date as stop date.
                         .Parameters("@paraccStopFlag").Value = IIf(CType(DGSelect.Items(i).FindControl("CBSelect"), CheckBox).Checked, "1", "0")
-                        .Parameters("@paraccStopDate").Value = IIf(CType(DGSelect.Items(i).FindControl("CBSelect"), CheckBox).Checked, Format(Date.Today.Date(), "yyyy/MM/dd"), DBNull.Value)
+                        .Parameters("@paraccStopDate").Value = IIf(CType(DGSelect.Items(i).FindControl("CBSelect"), CheckBox).Checked, Format(Date.Today, "yyyy/MM/dd"), DBNull.Value)
 
                         .ExecuteNonQuery()
                     Next
@@ -1027,7 +1027,7 @@ Public Class FrmAccCode
                 rowSel("accOutlayCode") = Me.ViewState("UnSelectDT").Rows(i).Item("oulOutlayCode")
                 rowSel("oulOutlayName") = Me.ViewState("UnSelectDT").Rows(i).Item("oulOutlayName")
 
-                rowSel("accCreateDate") = Format(Date.Today.Date(), "yyyy/MM/dd")
+                rowSel("accCreateDate") = Format(Date.Today, "yyyy/MM/dd")
                 rowSel("accStopFlag") = 0                    ''檢查是否帶過來
                 Me.ViewState("SelectDT").Rows.Add(rowSel)
                 Me.ViewState("UnSelectDT").Rows(i).Delete()

@@ -439,8 +439,8 @@ Public Class FrmBizName
     ''' with " and " so it can be appended to an existing WHERE. With no criteria it returns "".
     ''' </summary>
     Private Function FindWhereText() As String
-        Dim strFindID As String = CStr(ViewState("strFindID"))
-        Dim strFindName As String = CStr(ViewState("strFindName"))
+        Dim strFindID As String = ViewState("strFindID")
+        Dim strFindName As String = ViewState("strFindName")
         If strFindName <> "" Then
             Return " and bizName like '" & Replace(strFindName, "'", "''") & "%'"
         End If

@@ -108,12 +108,12 @@ Public Class FrmDepBiz
     ''' </summary>
     Private Sub LoadDDLData(Optional ByVal EmptyFlag As Boolean = False)
         If EmptyFlag = True Then
-            WebDDListFun.SetItems(DDLDep, codDepartName.GetUserDepNameDT(Nothing, Nothing, Date.Today.Date, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.DepOnly), "......", Nothing, False, False)
-            WebDDListFun.SetItems(DDLWorkUnit, BasicDataDT.GetWorkUnitDT(Nothing, intDefYear, Nothing, Nothing, Date.Today.Date, ":", Nothing, Nothing), "......", Nothing, False, False)
+            WebDDListFun.SetItems(DDLDep, codDepartName.GetUserDepNameDT(Nothing, Nothing, Date.Today, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.DepOnly), "......", Nothing, False, False)
+            WebDDListFun.SetItems(DDLWorkUnit, BasicDataDT.GetWorkUnitDT(Nothing, intDefYear, Nothing, Nothing, Date.Today, ":", Nothing, Nothing), "......", Nothing, False, False)
 
         Else
-            WebDDListFun.SetItems(DDLDep, codDepartName.GetUserDepNameDT(Nothing, Nothing, Date.Today.Date, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.DepOnly), Nothing, Nothing, False, True)
-            WebDDListFun.SetItems(DDLWorkUnit, BasicDataDT.GetWorkUnitDT(Nothing, intDefYear, Nothing, Nothing, Date.Today.Date, ":", Nothing, Nothing), Nothing, Nothing, False, True)
+            WebDDListFun.SetItems(DDLDep, codDepartName.GetUserDepNameDT(Nothing, Nothing, Date.Today, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.DepOnly), Nothing, Nothing, False, True)
+            WebDDListFun.SetItems(DDLWorkUnit, BasicDataDT.GetWorkUnitDT(Nothing, intDefYear, Nothing, Nothing, Date.Today, ":", Nothing, Nothing), Nothing, Nothing, False, True)
 
         End If
 
@@ -423,7 +423,7 @@ Public Class FrmDepBiz
             ' StrToDate, so the two formats must agree.
             e.Item.Cells(3).Text = BaseBiz.WDateToCDate(e.Item.Cells(3).Text)
             ' A stop flag of "1" shows as Y, and any other value, including empty, shows as N.
-            e.Item.Cells(4).Text = CType(IIf(e.Item.Cells(4).Text = "1", "Y", "N"), String)
+            e.Item.Cells(4).Text = IIf(e.Item.Cells(4).Text = "1", "Y", "N")
 
             e.Item.Cells(5).Text = BaseBiz.WDateToCDate(e.Item.Cells(5).Text)
 

@@ -64,10 +64,10 @@ Partial Class FrmDepCode
   If IsPostBack = False Then
    ' Only teams valid as of today are offered; ShowGridSelectData adds a record's teaCode that is
    ' no longer in the list, so a save keeps it.
-   Call ToolsFun.WebDDListFun.SetItems(DDLTeam, DB.BasicData.DAT.BasicDataDT.GetTeamDT("", Nothing, Nothing, Today.Date, Nothing, Nothing), Nothing, Nothing, False, False)
+   Call ToolsFun.WebDDListFun.SetItems(DDLTeam, DB.BasicData.DAT.BasicDataDT.GetTeamDT("", Nothing, Nothing, Today, Nothing, Nothing), Nothing, Nothing, False, False)
    ' On first load the filter comes from the hidden TBFindSql field, which BtnSearch_Click fills
    ' with the current search fragment.
-   Call LoadDataSet(CStr(intDefYear), , , , , TBFindSql.Value)
+   Call LoadDataSet(intDefYear, , , , , TBFindSql.Value)
    Call BtnSaveStatus()
 
    '設定刪除的確認訊息
@@ -431,7 +431,7 @@ Partial Class FrmDepCode
   DDLCtrlFlag.SelectedIndex = -1
   DDLTeamFlag.SelectedIndex = -1
   ' A new record's create date defaults to today.
-  TBCreateDate.Text = BaseBiz.WDateToCDate(CStr(Today))
+  TBCreateDate.Text = BaseBiz.WDateToCDate(Today)
   ' Index 0 is the default stop state, matching the value UpdateAddData stores from SelectedIndex.
   DDLStop.SelectedIndex = 0
   TBStopDate.Text = ""
@@ -532,7 +532,7 @@ Partial Class FrmDepCode
      Me.ViewState("strWorkStatus") <> "edit" AndAlso _
      Me.ViewState("strWorkStatus") <> "search" Then
    DataGrid1.CurrentPageIndex = e.NewPageIndex
-   Call LoadDataSet(CStr(intDefYear), , , , , GetFindSql())
+   Call LoadDataSet(intDefYear, , , , , GetFindSql())
   End If
  End Sub 'DataGrid1_PageIndexChanged
 
@@ -605,7 +605,7 @@ Partial Class FrmDepCode
  '*******************************************************************************************
  Private Sub BtnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnCancel.Click
   Me.ViewState("strWorkStatus") = "cancel"
-  Call LoadDataSet(CStr(intDefYear), , , , , GetFindSql())
+  Call LoadDataSet(intDefYear, , , , , GetFindSql())
   Call BtnSaveStatus()
   ' Cancelling out of search mode must relabel the button so the next click opens search again
   ' instead of running it.
@@ -647,7 +647,7 @@ Partial Class FrmDepCode
    ' "save" takes the form out of edit mode, so Page_PreRender refills the fields from the
    ' database.
    Me.ViewState("strWorkStatus") = "save"
-   Call LoadDataSet(CStr(intDefYear), , , , , GetFindSql())
+   Call LoadDataSet(intDefYear, , , , , GetFindSql())
    Call BtnSaveStatus()
   Else
    Call ToolsFun.WebMsgFun.Show(strWarnMessage)
@@ -675,7 +675,7 @@ Partial Class FrmDepCode
    If blnDeleted And DataGrid1.CurrentPageIndex <> 0 And DataGrid1.Items.Count = 1 Then
     DataGrid1.CurrentPageIndex -= 1
    End If
-   Call LoadDataSet(CStr(intDefYear), , , , , GetFindSql())
+   Call LoadDataSet(intDefYear, , , , , GetFindSql())
   Else
    Call ToolsFun.WebMsgFun.Show("無資料可刪除")
   End If
@@ -722,7 +722,7 @@ Partial Class FrmDepCode
    ' The filter is stored in the ViewState keys first, because GetFindSql reads them. The result
    ' is also kept in the hidden field for Page_Load.
    TBFindSql.Value = GetFindSql()
-   Call LoadDataSet(CStr(intDefYear), , , , , GetFindSql())
+   Call LoadDataSet(intDefYear, , , , , GetFindSql())
    sender.text = "查詢"
 
    Call BtnSaveStatus()
@@ -753,8 +753,8 @@ Partial Class FrmDepCode
  ''' </summary>
  Private Function GetFindSql() As String
   Dim strFindSql As String = ""
-  Dim strFindID As String = CStr(Me.ViewState("strFindID"))
-  Dim strFindName As String = CStr(Me.ViewState("strFindName"))
+  Dim strFindID As String = Me.ViewState("strFindID")
+  Dim strFindName As String = Me.ViewState("strFindName")
   If strFindID <> "" Then
    strFindSql = " and  dptCode= '" + Replace(strFindID, "'", "''") + "'"
   End If

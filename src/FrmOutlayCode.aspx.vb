@@ -107,7 +107,7 @@ Public Class FrmOutlayCode
 				' mnuMode holds key=value pairs separated by "&" with case-insensitive keys. "mod"
 				' sets strModFlag, and "TableName" replaces the default table used by every query
 				' on this page.
-				Dim arr As String() = Split(CStr(objDefMenuHT("mnuMode") & ""), "&") '取出所有之帶入參數
+				Dim arr As String() = Split(objDefMenuHT("mnuMode") & "", "&") '取出所有之帶入參數
 				For i As Integer = 0 To UBound(arr)
 					If LCase(Split(arr(i), "=")(0)) = "mod" Then
 						strModFlag = Split(arr(i), "=")(1)
@@ -365,7 +365,7 @@ Public Class FrmOutlayCode
 
 	Private Sub TxtClear()
 		TBLevel.Text = ""
-		TBCreateDate.Text = BaseBiz.WDateToCDate(CStr(Date.Today.Year) & "/01/01")
+		TBCreateDate.Text = BaseBiz.WDateToCDate(Date.Today.Year & "/01/01")
 		TBID.Text = ""
 		TBName.Text = ""
 		TBNo.Text = ""

@@ -32,7 +32,7 @@ Partial Class FrmPlanCode
         BtnPrint.Visible = False
         Dim strMenuID As String
         ' A missing session value converts to 0.
-        intDefYear = CType(Session("Default_Year"), Integer)
+        intDefYear = Session("Default_Year")
 
         '======================================================================
         strMenuID = Request.QueryString("MenuID")
@@ -49,7 +49,7 @@ Partial Class FrmPlanCode
                 ' mnuMode is read as key=value pairs separated by '&', with keys matched
                 ' case-insensitively. "mod" sets strModFlag and "TableName" replaces the default
                 ' table for every query on this page. A mod or TableName entry with no '=' throws.
-                Dim sMode As String() = Split(CType(sl.Item("mnuMode") & "", String), "&")
+                Dim sMode As String() = Split(sl.Item("mnuMode") & "", "&")
                 '取Mode
                 Dim i As Integer
                 For i = 0 To UBound(sMode)
@@ -105,8 +105,8 @@ Partial Class FrmPlanCode
     '由查詢條件組出篩選字串
     Private Function GetFindSql() As String
         ' The filter lives in ViewState so it survives paging and saving until the next search.
-        Dim strID As String = CType(Me.ViewState("strFindID"), String)
-        Dim strName As String = CType(Me.ViewState("strFindName"), String)
+        Dim strID As String = Me.ViewState("strFindID")
+        Dim strName As String = Me.ViewState("strFindName")
         Dim strFind As String = ""
         ' Code is matched exactly and name by prefix, with quotes doubled. For example, name O'Ne
         ' gives " And plnPlanName like 'O''Ne%'". The result starts with " And", so it must be
@@ -346,7 +346,7 @@ Partial Class FrmPlanCode
     End Sub
     Private Sub TxtClear()
         TBLevel.Text = ""
-        TBCreateDate.Text = BaseBiz.WDateToCDate(CStr(Date.Today.Year) & "/01/01")
+        TBCreateDate.Text = BaseBiz.WDateToCDate(Date.Today.Year & "/01/01")
         TBID.Text = ""
         TBName.Text = ""
         TBNo.Text = ""

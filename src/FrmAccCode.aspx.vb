@@ -398,7 +398,6 @@ Public Class FrmAccCode
          Optional ByVal parOrderTxt As String = Nothing) As DataTable
 
         Dim field As String = Nothing
-        Dim dtUnSel As DataTable
 
         field &= " Select FullOulCode As oulOutlayCode, oulOutlayName " & vbCrLf _
              & "       From (" & vbCrLf _
@@ -427,8 +426,7 @@ Public Class FrmAccCode
             field &= " 1 , 2 "
         End If
 
-        dtUnSel = ToolsFun.MsDbFun.GetDbTable(field, Nothing, Nothing, Nothing, -1)
-        Return dtUnSel
+        Return ToolsFun.MsDbFun.GetDbTable(field, Nothing, Nothing, Nothing, -1)
     End Function
 
 
@@ -668,16 +666,15 @@ Public Class FrmAccCode
     ''' dropdowns, so changing department or plan while editing moves the links to the new pair.
     ''' </summary>
     Private Sub BtnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnSave.Click
-        Dim strCheck As String, strSaveStatus As String
+        Dim strCheck As String
 
         '檢查資料
         strCheck = CheckAllInputData()
         If strCheck = "OK" Then
             '檢查成功,更新資料
             If Me.ViewState("strWorkStatus") = "edit" Then
-                strSaveStatus = UpdateEditData()
                 '存檔儲存不成功
-                If strSaveStatus = "N" Then
+                If UpdateEditData() = "N" Then
 
                     Exit Sub
                 End If

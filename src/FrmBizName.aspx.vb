@@ -540,7 +540,6 @@ Public Class FrmBizName
     End Function
 
     Private Sub UpdateDeleteData()
-        Dim strSqlTxt As String
         Dim objCmd As New SqlCommand
 
         If CheckDataExistStatus(Trim(TBID.Text)) < 1 Then
@@ -570,7 +569,6 @@ Public Class FrmBizName
     End Sub
 
     Private Function UpdateEditData() As String
-        Dim strSqlTxt As String
         Dim objCmd As New SqlCommand
 
         With objCmd
@@ -627,7 +625,6 @@ Public Class FrmBizName
     End Function
 
     Private Function UpdateAddData()
-        Dim strSqlTxt As String
         Dim objCmd As New SqlCommand
 
         With objCmd

@@ -50,7 +50,6 @@ Public Class FrmDepBiz
         Dim pmode As String
         Dim arr1() As String
 
-        Dim mlong As Integer
         Dim i As Integer
         ' A MenuID is required. Without it, or without a matching menu, the response ends before
         ' any data is loaded.
@@ -66,8 +65,7 @@ Public Class FrmDepBiz
                 ' is read from it. For example, "strTableName=codCtrlDepBiz&x=1" gives
                 ' codCtrlDepBiz.
                 arr1 = Split(pmode, "&")
-                mlong = UBound(arr1)
-                For i = 0 To mlong
+                For i = 0 To UBound(arr1)
                     '將引數代入
                     Select Case LCase(Split(arr1(i), "=")(0))
                         Case LCase("strTableName")
@@ -695,7 +693,6 @@ Public Class FrmDepBiz
     ''' row, so an edit may change the year, department or unit of the link.
     ''' </summary>
     Private Function UpdateEditData() As String
-        Dim strsql As String
         Dim ComObj As New SqlClient.SqlCommand
 
         With ComObj
@@ -758,7 +755,6 @@ Public Class FrmDepBiz
     ''' </summary>
     Private Function UpdateAddData()
 
-        Dim strsql As String
         Dim ComObj As New SqlClient.SqlCommand
 
         With ComObj

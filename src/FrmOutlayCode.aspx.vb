@@ -655,7 +655,6 @@ Public Class FrmOutlayCode
 	End Sub
 
 	Private Function UpdateEditData() As String
-		Dim updtCom As String
 		Dim SqlCn As SqlClient.SqlConnection = MsDbFun.NewConn(Nothing, Nothing)
 		Dim SqlCm As SqlClient.SqlCommand
 		Dim SqlTa As SqlClient.SqlTransaction
@@ -730,7 +729,6 @@ Public Class FrmOutlayCode
 	End Function
 
 	Private Function UpdateAddData()
-		Dim strSql As String
 		Dim SqlCn As SqlClient.SqlConnection = MsDbFun.NewConn(Nothing, Nothing)
 		Dim SqlCm As SqlClient.SqlCommand
 		Dim SqlTa As SqlClient.SqlTransaction

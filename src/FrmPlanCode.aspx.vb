@@ -503,7 +503,6 @@ Partial Class FrmPlanCode
     '-----------儲存編修資料時----------
     Private Sub BtnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSave.Click
         Dim strErrMsg As String
-        Dim objFlg As Object  '內容或欄位的檢查結果
         strErrMsg = CheckAllInputData()
         If strErrMsg = "OK" Then
             If Me.ViewState("strWorkStatus") = "edit" Then
@@ -511,8 +510,7 @@ Partial Class FrmPlanCode
                 ' page then stays in its current mode so the input is not lost.
                 If UpdateEditData() = "N" Then Exit Sub
             ElseIf Me.ViewState("strWorkStatus") = "add" Then
-                objFlg = UpdateAddData()
-                If objFlg = "N" Then
+                If UpdateAddData() = "N" Then
                     Exit Sub
                 Else
                     '儲存新增計畫代碼

@@ -73,12 +73,12 @@ Public Class FrmAccCode
         strLoginUserNo = Session("Login_UserNo")
 
         '取得傳入此頁面的參數
-        Dim MeID As String
-        MeID = Request.QueryString("MenuID")
+        Dim strMenuID As String
+        strMenuID = Request.QueryString("MenuID")
         '取得使用者權限
-        If MeID <> Nothing Then
+        If strMenuID <> Nothing Then
             Dim sTmpList As SortedList
-            sTmpList = SysDataDT.GetMenuModeDT(MeID, Nothing)
+            sTmpList = SysDataDT.GetMenuModeDT(strMenuID, Nothing)
             If sTmpList("PK_MnuNo") & "" = "" Then
                 WebMsgFun.Show("您沒有權限進入此單元。")
                 Response.End()

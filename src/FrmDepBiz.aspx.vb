@@ -45,7 +45,7 @@ Public Class FrmDepBiz
         ' The working year comes from the session and is read again on each request.
         intDefYear = Session("Default_Year")
 
-        Dim ParMnuId As String
+        Dim strMenuID As String
         Dim sl As SortedList
         Dim pmode As String
         Dim arr1() As String
@@ -53,9 +53,9 @@ Public Class FrmDepBiz
         Dim i As Integer
         ' A MenuID is required. Without it, or without a matching menu, the response ends before
         ' any data is loaded.
-        ParMnuId = Request.QueryString("MenuID")
-        If ParMnuId <> Nothing Then
-            sl = SysDataDT.GetMenuModeDT(ParMnuId, Nothing)
+        strMenuID = Request.QueryString("MenuID")
+        If strMenuID <> Nothing Then
+            sl = SysDataDT.GetMenuModeDT(strMenuID, Nothing)
             If sl("PK_MnuNo") & "" = "" Then
                 WebMsgFun.Show("您沒有權限進入此單元。")
                 Response.End()
@@ -469,12 +469,12 @@ Public Class FrmDepBiz
 
     Private Sub BtnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSave.Click
 
-        Dim objstr As String
+        Dim strErr As String
         ' CheckAllInputData returns "OK" or a message to show. On a message the mode stays
         ' unchanged, so the user can correct the input.
-        objstr = CheckAllInputData()
+        strErr = CheckAllInputData()
 
-        If objstr = "OK" Then
+        If strErr = "OK" Then
 
             If ViewState("strWorkStatus") = "edit" Then
                 ' "N" means the database call failed and the error was already shown. The page
@@ -499,7 +499,7 @@ Public Class FrmDepBiz
             BtnSaveStatus()
 
         Else
-            WebMsgFun.Show(objstr)
+            WebMsgFun.Show(strErr)
         End If
 
     End Sub

@@ -162,11 +162,11 @@ Partial Class FrmDepCode
    parYear = ToolsFun.WebDateFun.GetWorkCYear(Nothing, 0)
   End If
 
-  Dim HumDT As DataTable = New DataTable
+  Dim objDepDT As DataTable = New DataTable
 
   ' The current search filter is applied so the fields show the same record the grid row shows.
-  HumDT = DB.BasicData.DAT.BasicDataDT.GetDepDT(" Select *  ", parID, Nothing, Nothing, 0, False, GetFindSql(), parOrderTxt)
-  With HumDT
+  objDepDT = DB.BasicData.DAT.BasicDataDT.GetDepDT(" Select *  ", parID, Nothing, Nothing, 0, False, GetFindSql(), parOrderTxt)
+  With objDepDT
    If .Rows.Count > 0 Then
     ShowGridSelectData(.Rows(0))
    End If
@@ -198,12 +198,12 @@ Partial Class FrmDepCode
   If parYear = Nothing Then
    parYear = ToolsFun.WebDateFun.GetWorkCYear(Nothing, 0)
   End If
-  Dim HumDT As DataTable = New DataTable
+  Dim objDepDT As DataTable = New DataTable
   Dim rowCount As Integer
 
-  HumDT = DB.BasicData.DAT.BasicDataDT.GetDepDT(" Select *  ", Nothing, Nothing, Nothing, 0, False, parWhereTxt, parOrderTxt)
+  objDepDT = DB.BasicData.DAT.BasicDataDT.GetDepDT(" Select *  ", Nothing, Nothing, Nothing, 0, False, parWhereTxt, parOrderTxt)
 
-  With HumDT
+  With objDepDT
 
    If .Rows.Count > 0 Then
     For rowCount = 0 To .Rows.Count - 1
@@ -211,7 +211,7 @@ Partial Class FrmDepCode
       ShowGridSelectData(.Rows(rowCount))
       ' The grid is rebound to this full table so the page index computed below refers to the same
       ' rows.
-      DataGrid1.DataSource = HumDT
+      DataGrid1.DataSource = objDepDT
       ' Maps the row's position in the whole filtered table to a page and a row on that page. With
       ' PageSize 10 and rowCount 23, the grid goes to page 2 (the third page) and row 3 on it.
       DataGrid1.SelectedIndex = rowCount Mod DataGrid1.PageSize
@@ -976,7 +976,7 @@ Partial Class FrmDepCode
 
 
  '*******************************************************************************************
- '** FuncStop: UpdateAddData
+ '** Function: UpdateAddData
  '** Abstract: 資料新增
  '** Input: 
  '** Returns: 

@@ -294,7 +294,7 @@ Public Class FrmOutlayCode
 		Me.TBSearchSql.Text = "輸入用途別代碼"
 	End Sub
 
-	Private Sub UpdatChildCnt()
+	Private Sub UpdateChildCnt()
 		Dim strSql As String
 		' Sets oulChildCnt for every row in every year: the number of rows in the same year whose
 		' code starts with this row's code, minus one for the row itself. With rows 12, 121 and
@@ -501,7 +501,7 @@ Public Class FrmOutlayCode
 			End If
 			' Child counts are recomputed after both add and edit, outside the save transaction,
 			' after it has committed.
-			Call UpdatChildCnt()
+			Call UpdateChildCnt()
 			Me.ViewState("strWorkStatus") = "save"
 			LoadDataSet(intWYear, , , 1, , GetFindSql())
 			BtnSaveStatus()

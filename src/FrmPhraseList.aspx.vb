@@ -201,7 +201,7 @@ Public Class FrmPhraseCode
         objCurrentDT = GetPhraseDT(, , strSysUserNo,, strDefTeamNo, parWhereTxt, parOrderTxt, strDefDepNo) '設定資料集
         With objCurrentDT
             If .Rows.Count > 0 Then
-                For mmi = 0 To .Rows.Count - 1 'B13
+                For mmi = 0 To .Rows.Count - 1
                     If .Rows(mmi).Item("phaCode") = parID And .Rows(mmi).Item("usrNo") = strSysUserNo And .Rows(mmi).Item("teaCode") = parTeamCode Then
                         ShowGridSelectData(.Rows(mmi))
                         DataGrid1.DataSource = objCurrentDT
@@ -468,8 +468,8 @@ Public Class FrmPhraseCode
         Else
             DataGrid1.CurrentPageIndex = 0 'DataGrid起始頁
             DataGrid1.SelectedIndex = -1
-            ViewState("strFindID") = TBID.Text 'A11代碼
-            ViewState("strFindName") = TBName.Text 'A14名稱
+            ViewState("strFindID") = TBID.Text '代碼
+            ViewState("strFindName") = TBName.Text '名稱
             TBFindSql.Value = GetFindWhereText()
 
             LoadDataSet(, , strSysUserNo,, strDefTeamNo, GetFindWhereText())

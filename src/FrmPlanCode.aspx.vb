@@ -218,13 +218,13 @@ Partial Class FrmPlanCode
         If Me.ViewState("strWorkStatus") <> "add" AndAlso Me.ViewState("strWorkStatus") <> "edit" AndAlso Me.ViewState("strWorkStatus") <> "search" Then
 
             If DataGrid1.Items.Count > 0 Then
-                '[1]決定DataGrid1.SelectedIndex 
+                '決定DataGrid1.SelectedIndex 
                 If DataGrid1.SelectedIndex > DataGrid1.Items.Count - 1 Then
                     DataGrid1.SelectedIndex = DataGrid1.Items.Count - 1
                 ElseIf DataGrid1.SelectedIndex < 0 Then
                     DataGrid1.SelectedIndex = 0
                 End If
-                '[2]取得Detail資料
+                '取得Detail資料
                 If strAddID <> Nothing Then     '新增時才會進來
                     MoveToCurrentData(Session("Default_Year"), strAddID, GetFindSql())
                     strAddID = Nothing
@@ -233,7 +233,7 @@ Partial Class FrmPlanCode
                     ' paths read the same cells.
                     GetCurrentData(Session("Default_Year"), DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text)      '更新目前資料
                 End If
-                '[5]標示目前資料列
+                '標示目前資料列
                 DataGrid1.Items(DataGrid1.SelectedIndex).Cells(0).Text = "V"
 
             Else
@@ -241,13 +241,13 @@ Partial Class FrmPlanCode
             End If
         Else
             If DataGrid1.Items.Count > 0 Then
-                '[1]決定DataGrid1.SelectedIndex 
+                '決定DataGrid1.SelectedIndex 
                 If DataGrid1.SelectedIndex > DataGrid1.Items.Count - 1 Then
                     DataGrid1.SelectedIndex = DataGrid1.Items.Count - 1
                 ElseIf DataGrid1.SelectedIndex < 0 Then
                     DataGrid1.SelectedIndex = 0
                 End If
-                '[5]標示目前資料列
+                '標示目前資料列
                 DataGrid1.Items(DataGrid1.SelectedIndex).Cells(0).Text = "V"
             End If
         End If
@@ -868,7 +868,7 @@ Partial Class FrmPlanCode
 
     End Function
     '更新最後層級數
-    Private Sub UpdateLevelEnd(ByVal parSqlCm As SqlCommand, Optional ByVal parPlanCode As String = Nothing, Optional ByVal parOulYear As Integer = 0)
+    Private Sub UpdateLevelEnd(ByVal parSqlCm As SqlCommand, Optional ByVal parPlanCode As String = Nothing, Optional ByVal parPlanYear As Integer = 0)
         With parSqlCm
             ' The same command object is reused after the insert, update or delete, so the earlier
             ' parameters must be dropped first. The command keeps its connection and transaction,
@@ -894,8 +894,8 @@ Partial Class FrmPlanCode
                 Else
                     .Add(New SqlParameter("@parPlanCode", Trim(TBID.Text)))
                 End If
-                If parOulYear > 0 Then
-                    .Add(New SqlParameter("@parPlanYear", parOulYear))
+                If parPlanYear > 0 Then
+                    .Add(New SqlParameter("@parPlanYear", parPlanYear))
                 Else
                     .Add(New SqlParameter("@parPlanYear", Val(Trim(TBYear.Text))))
                 End If
